@@ -10,8 +10,6 @@ using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using log4net;
 using System.Globalization;
-using SyneNia.Platform.Utilities.NetCDF;
-using SyneNia.Platform.Utilities.NetCDF.Interface;
 
 namespace SyneNia.UKFSSTDriver
 {
