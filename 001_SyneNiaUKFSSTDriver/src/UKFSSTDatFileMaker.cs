@@ -372,11 +372,18 @@ namespace SyneNia.UKFSSTDriver {
                 string sstURL, string fileNameSuggestion) {
             IList<String> outputList = null;
 
-            // "last SST" reuses every file currently in outputDir, as left by the previous run.
+            // "last SST" reuses the grids (RS20... and AG20... files) the previous run left in
+            // outputDir, in name order; the download and its URL record stay out of the list.
             if (sstURL.Equals("last SST")) {
-                // simply get the last one which is stored in the outputDir
-                string[] filePath = Directory.GetFiles(outputDir);
-                outputList = new List<String>(filePath);
+                List<String> grids = new List<String>();
+                foreach (string filePath in Directory.GetFiles(outputDir)) {
+                    string name = Path.GetFileName(filePath);
+                    if (name.StartsWith("RS20") || name.StartsWith("AG20")) {
+                        grids.Add(outputDir + name);
+                    }
+                }
+                grids.Sort(StringComparer.Ordinal);
+                outputList = grids;
             } else if (sstURL.Equals("from file")) {
                 // they have selected an existing file containintng all the SST files
 
