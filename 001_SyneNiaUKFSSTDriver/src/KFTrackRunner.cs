@@ -368,9 +368,9 @@ namespace SyneNia.UKFSSTDriver
             else
             {
                 DirectoryInfo di = new DirectoryInfo(Directory.GetCurrentDirectory());
-                // On Windows this pattern matches case-insensitively. The order of the returned
+                // The extension is matched in any case, as on Windows. The order of the returned
                 // files is not guaranteed, so with several matches the choice is arbitrary.
-                FileInfo[] files = di.GetFiles("mpt_*.DAT");
+                FileInfo[] files = Array.FindAll(di.GetFiles("mpt_*"), f => f.Extension.ToLower() == ".dat");
                 if (files.Length == 0)
                 {
                     return "";

@@ -1,0 +1,119 @@
+using System;
+using System.Data;
+using System.IO;
+using System.Windows.Forms;
+using SyneNia.UKFSSTDriver;
+using SyneNia.UKFSSTDriver.Properties;
+using Xunit;
+
+// Runs go through the kftrack stand-in (stubs/kftrack, copied beside this assembly) and read its
+// outputs through the ODBC text driver registered in $ODBCSYSINI/odbcinst.ini.
+public class KFTrackRunTests
+{
+    private static readonly string driverFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
+        + @"\SyneNia\UKFSSTDriver";
+    private static readonly string workingFolder = driverFolder + @"\WorkingFolder";
+
+    private class Reporter : IProgressReporter
+    {
+        public bool EndedWithSuccess { get; set; }
+        public string ErrorString { get; set; }
+        public void ReportError(string errorMessage) { ErrorString = errorMessage; EndedWithSuccess = false; }
+        public void OperationSuccess() { EndedWithSuccess = true; }
+        public void ProgressReport(string report, int step, int max) { }
+        public DialogResult MessageUser(string m, string c, MessageBoxButtons b, MessageBoxIcon i) { return DialogResult.No; }
+        public DialogResult MessageUser(string m, string c, MessageBoxButtons b, MessageBoxIcon i, MessageBoxDefaultButton d) { return DialogResult.No; }
+        public void Report(string report) { }
+        public void AddLayer() { }
+        public void RemoveLayer() { }
+        public void ProcessAborted() { }
+        public DialogResult ShowFormAsDialog(Form form) { return DialogResult.Cancel; }
+        public bool CancelRequested() { return false; }
+    }
+
+    private static DataSet Nominal(params double[] lonLat)
+    {
+        DataTable dt = new DataTable(KFilterRunner.TABLE_NOMINAL_TRACK);
+        dt.Columns.Add(KFilterRunner.COL_COMPOSITE_DATE, typeof(DateTime));
+        dt.Columns.Add(KFilterRunner.COL_LONGITUDE, typeof(double));
+        dt.Columns.Add(KFilterRunner.COL_LATITUDE, typeof(double));
+        for (int i = 0; i < lonLat.Length; i += 2)
+            dt.Rows.Add(new DateTime(2010, 3, 1).AddDays(i), lonLat[i], lonLat[i + 1]);
+        DataSet ds = new DataSet();
+        ds.Tables.Add(dt);
+        return ds;
+    }
+
+    // The working folder emptied, as Execute leaves it before the program runs.
+    private static void EmptyWorkingFolder()
+    {
+        if (Directory.Exists(workingFolder))
+            Directory.Delete(workingFolder, true);
+        Directory.CreateDirectory(workingFolder);
+    }
+
+    [Fact]
+    public void KFTrackRunFillsBothTracksAndReturnsTheParFileParameters()
+    {
+        Directory.CreateDirectory(driverFolder);
+        Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
+        KFTrackParam init = new KFTrackParam();
+        init.D = 150;
+        DataSet ds = Nominal(200.5, 20.25, 201, 21, 201.75, 21.5, 202.25, 22.5);
+        KFilterParam param;
+
+        new KFTrackRunner().Execute("", "track", null, new Reporter(), init, out param, ref ds, "");
+
+        DataTable mpt = ds.Tables[KFilterRunner.TABLE_MOST_PROBABLE_TRACK];
+        Assert.Equal(4, mpt.Rows.Count);
+        Assert.Equal(201.75, Convert.ToDouble(mpt.Rows[2][KFilterRunner.COL_LONGITUDE]));
+        Assert.Equal(21.5, Convert.ToDouble(mpt.Rows[2][KFilterRunner.COL_LATITUDE]));
+        Assert.Equal("3/5/2010", mpt.Rows[2][1].ToString());
+        Assert.True(Convert.ToDouble(mpt.Rows[2]["Psmooth22"]) > 0);
+        Assert.Equal("22.5", ds.Tables[KFilterRunner.TABLE_PREDICTED_TRACK].Rows[3][KFilterRunner.COL_LATITUDE].ToString());
+        // The default switches: D, by, sx, sy, and a0, b0 of the solstice variance.
+        Assert.Equal(6, param.NumParams);
+        Assert.True(param.NegLogLike > 0);
+        Assert.True(param.Converges);
+        Assert.Equal(150, param.D);
+        Assert.Equal(0.001, param.A0);
+        Assert.True(param.DStdDev > 0);
+        Assert.True(File.Exists(workingFolder + @"\KFTrackParam.xml"));
+    }
+
+    [Fact]
+    public void ImportWithoutTheMptFileReportsItAndGivesNoParameters()
+    {
+        EmptyWorkingFolder();
+        KFTrackRunner runner = new KFTrackRunner();
+        KFilterParam param;
+
+        runner.Import("", new KFTrackParam(), out param, Nominal(200, 20));
+
+        Assert.Null(param);
+        Assert.Equal("No mpt_*.out file was found, application looking for mpt_001011110.dat", runner.Error);
+    }
+
+    // Import finds the file named from the parameter set's switches; with no parameters and no saved
+    // XML, it takes the first mpt file and decodes the switches back from its name.
+    [Fact]
+    public void MptFileNameBuiltFromTheSwitchesDecodesBackToThem()
+    {
+        EmptyWorkingFolder();
+        File.WriteAllText(workingFolder + @"\mpt_110100101.dat", "#\n#\n#\n0 3/1/2010 200 20 0 0 0 0 200 20\n");
+        KFTrackParam p = new KFTrackParam();
+        p.UActive = true; p.VActive = true; p.DActive = false; p.BXActive = true; p.BYActive = false;
+        p.SXActive = false; p.SYActive = true; p.VarFlag = KFilterParam.DAILY;
+        KFTrackRunner runner = new KFTrackRunner();
+        KFilterParam param;
+
+        runner.Import("", p, out param, Nominal(200, 20));
+        Assert.DoesNotContain("No mpt_", runner.Error ?? "");
+
+        runner.Import("", null, out param, Nominal(200, 20));
+        Assert.NotNull(param);
+        Assert.Equal(new[] { true, true, false, true, false, false, true },
+            new[] { param.UActive, param.VActive, param.DActive, param.BXActive, param.BYActive, param.SXActive, param.SYActive });
+        Assert.Equal(KFilterParam.DAILY, param.VarFlag);
+    }
+}
