@@ -12,11 +12,14 @@ if [ "${1:-}" != "test" ]; then
     [ -f "$mk" ] && make -s -C "$(dirname "$mk")"
   done
 
+  # The elevation grid is kept gzip'd in the repository.
+  gzip -dc 002_ALBENO/src/world.10min.elevation.gz > 002_ALBENO/src/world.10min.elevation
+
   # All .NET projects, through one solution made on the fly.
   mkdir -p build
   rm -f build/all.sln build/all.slnx
   dotnet new sln -o build -n all --format sln >/dev/null
-  projects=$(git ls-files '*.csproj' '*.vbproj' | grep -v -x -e '002_ALBENO/src/ALBENO.vbproj')
+  projects=$(git ls-files '*.csproj' '*.vbproj')
   dotnet sln build/all.sln add $projects >/dev/null
   dotnet build build/all.sln -nologo -v q -m:1
 

@@ -113,7 +113,7 @@ Partial Friend Class frmGPE
 		Next 
 		For i = 0 To LocCount - 1
 			' The depth column is always written as 0.
-			PrintLine(2, CStr(Year(TrackData(i).TimeDate)) & " " & CStr(Month(TrackData(i).TimeDate)) & " " & CStr(Day(TrackData(i).TimeDate)) & " " & CStr(Hour(TrackData(i).TimeDate)) & " " & CStr(Minute(TrackData(i).TimeDate)) & " " & CStr(Second(TrackData(i).TimeDate)) & " 0 " & CStr(TrackData(i).LL) & " " & CStr(TrackData(i).SST))
+			PrintLine(2, CStr(Year(TrackData(i).TimeDate)) & " " & CStr(Month(TrackData(i).TimeDate)) & " " & CStr(DateAndTime.Day(TrackData(i).TimeDate)) & " " & CStr(Hour(TrackData(i).TimeDate)) & " " & CStr(Minute(TrackData(i).TimeDate)) & " " & CStr(Second(TrackData(i).TimeDate)) & " 0 " & CStr(TrackData(i).LL) & " " & CStr(TrackData(i).SST))
 		Next 
 		FileClose(2)
 
@@ -156,7 +156,7 @@ Partial Friend Class frmGPE
 				' After sorting, a reading with the same time as the one before it is skipped, so
 				' only the first of each time is written.
 				If (TrackData(i).TimeDate <> td) Then
-					PrintLine(2, CStr(Year(TrackData(i).TimeDate)) & " " & CStr(Month(TrackData(i).TimeDate)) & " " & CStr(Day(TrackData(i).TimeDate)) & " " & CStr(Hour(TrackData(i).TimeDate)) & " " & CStr(Minute(TrackData(i).TimeDate)) & " " & CStr(Second(TrackData(i).TimeDate)) & " " & CStr(TrackData(i).SST))
+					PrintLine(2, CStr(Year(TrackData(i).TimeDate)) & " " & CStr(Month(TrackData(i).TimeDate)) & " " & CStr(DateAndTime.Day(TrackData(i).TimeDate)) & " " & CStr(Hour(TrackData(i).TimeDate)) & " " & CStr(Minute(TrackData(i).TimeDate)) & " " & CStr(Second(TrackData(i).TimeDate)) & " " & CStr(TrackData(i).SST))
 				End If
 				td = TrackData(i).TimeDate
 			Next 
@@ -253,7 +253,7 @@ Partial Friend Class frmGPE
 			w = LocHeader.Deploy.Lon
 			If w < 0 Then w = 360 + w
 			Print(2, CStr(w) & "," & CStr(LocHeader.Deploy.Lat) & ",")
-			Print(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "),")
+			Print(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "),")
 		Else
 			For i = 0 To LocHeader.Nloc - 1
 				If Not (LocMessage(i).Rejected Or LocMessage(i).UserRejected) Then Exit For
@@ -264,7 +264,7 @@ Partial Friend Class frmGPE
 			w = LocMessage(i).Longitude
 			If w < 0 Then w = 360 + w
 			Print(2, CStr(w) & "," & CStr(LocMessage(i).Latitude) & ",")
-			Print(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "),")
+			Print(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "),")
 		End If
 		Print(2, "fix.last=c(")
 		td = LocHeader.EndDate
@@ -272,7 +272,7 @@ Partial Friend Class frmGPE
 			w = LocHeader.Popup.Lon
 			If w < 0 Then w = 360 + w
 			Print(2, CStr(w) & "," & CStr(LocHeader.Popup.Lat) & ",")
-			PrintLine(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "), scan=F)")
+			PrintLine(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "), scan=F)")
 		Else
 			' The last accepted message is found by searching backwards and used as the end fix
 			' when no pop-up date is given.
@@ -284,7 +284,7 @@ Partial Friend Class frmGPE
 			w = LocMessage(i).Longitude
 			If w < 0 Then w = 360 + w
 			Print(2, CStr(w) & "," & CStr(LocMessage(i).Latitude) & ",")
-			PrintLine(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "), scan=F)")
+			PrintLine(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "), scan=F)")
 		End If
 		PrintLine(2, "#fit <- trackit(prep.track, D.i=400, ss2.ph=-1, ss3.ph=-1, D.ph=2)")
 		PrintLine(2, "#fit <- trackit(prep.track, D.i=400, ss3.ph=-1)")

@@ -14,7 +14,7 @@ Partial Friend Class frmGPE
     Public Sub mnuFileInfo_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileInfo.Click
         Dim had360long As Boolean
         had360long = LocHeader.Use360long
-        frmDeployRecover.Show()
+        frmDeployRecover.ShowDialog()
         If had360long <> LocHeader.Use360long Then
             ReformatLong()
             mnuLong360.Checked = LocHeader.Use360long
@@ -40,9 +40,10 @@ Partial Friend Class frmGPE
         fsDat = Nothing
         lblTermsOfUse.Visible = False
         If InputFileTitle <> "" Then
-            'UPGRADE_ISSUE: Form method frmGPE.FormUnload must be called with correct arguments. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="4C7FDE9E-5086-479F-841F-DA2CFD84B593"'
-            Call frmGPE_FormClosing(Me, New System.Windows.Forms.FormClosingEventArgs(System.Windows.Forms.CloseReason.None, True))
-            If Not Cancel Then
+            ' Closing the current analysis first may ask to save it; cancelling that keeps it open.
+            Dim closing As New System.Windows.Forms.FormClosingEventArgs(System.Windows.Forms.CloseReason.None, False)
+            Call frmGPE_FormClosing(Me, closing)
+            If Not closing.Cancel Then
                 flxMessage.Rows = 1
                 gPlot.Clear()
             Else

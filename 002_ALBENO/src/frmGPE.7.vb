@@ -33,13 +33,13 @@ Partial Friend Class frmGPE
         If iColLocQ = -1 Then iColLocQ = findCol(Title, "InitLocQ")
         If iColLocQ = -1 Then iColLocQ = findCol(Title, "ArgosLocQ")
         Dim iColLocTime As Short = findCol(Title, "LocationTime")
-        If iColLocTime = -1 Then iColLocTime = findCol(Title, "InitTime")
+        If iColLocTime = -1 Then iColLocTime = findCol(Title, "InitLocTime")
         If iColLocTime = -1 Then iColLocTime = findCol(Title, "ArgosLocTime")
         Dim iColLat As Short = findCol(Title, "Latitude")
         If iColLat = -1 Then iColLat = findCol(Title, "InitLat")
         If iColLat = -1 Then iColLat = findCol(Title, "ArgosLat")
         Dim iColLon As Short = findCol(Title, "Longitude")
-        If iColLon = -1 Then iColLon = findCol(Title, "InitLon")
+        If iColLon = -1 Then iColLon = findCol(Title, "InitLong")
         If iColLon = -1 Then iColLon = findCol(Title, "ArgosLong")
         Dim iColSSTTime As Short = findCol(Title, "SSTTime")
         Dim iColSSTDepth As Short = findCol(Title, "SSTDepth")
@@ -277,7 +277,7 @@ Partial Friend Class frmGPE
                             TempInteger = Hash(i)
                             TempID = CRC16(TempID, TempInteger)
 
-                            i = Day(.Dusk.TimeDate(0))
+                            i = DateAndTime.Day(.Dusk.TimeDate(0))
                             TempInteger = Hash(i)
                             TempID = CRC16(TempID, TempInteger)
 
@@ -424,7 +424,7 @@ Partial Friend Class frmGPE
                             TempInteger = Hash(k)
                             TempID = CRC16(TempID, TempInteger)
 
-                            k = Day(.Dawn.TimeDate(0))
+                            k = DateAndTime.Day(.Dawn.TimeDate(0))
                             TempInteger = Hash(k)
                             TempID = CRC16(TempID, TempInteger)
 

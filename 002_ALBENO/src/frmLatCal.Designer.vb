@@ -518,6 +518,10 @@
         Me.tabLatCal.Location = New System.Drawing.Point(16, 35)
         Me.tabLatCal.Name = "tabLatCal"
         Me.tabLatCal.OcxState = CType(resources.GetObject("tabLatCal.OcxState"), System.Windows.Forms.AxHost.State)
+        Me.tabLatCal.Tabs.Add("Day 1")
+        Me.tabLatCal.Tabs.Add("Day 2")
+        Me.tabLatCal.Tabs.Add("Day 3")
+        Me.tabLatCal.Tabs.Add("Day 4")
         Me.tabLatCal.Size = New System.Drawing.Size(389, 361)
         Me.tabLatCal.TabIndex = 6
         '

@@ -82,6 +82,7 @@ Partial Module modPublic
       DONTKNOW = 0
       WCLL = 1
       WCG2 = 2
+      NOSE = 2 'Sources up to this code (Srcs.DAP, Srcs.PAT) hold 12 light levels per record
    End Enum
 
 #Region "Global Public Variables"
@@ -333,9 +334,9 @@ BadGetTitle:
       'Introduces delay of d seconds
       If d = 0 Then Exit Sub
       ' This busy-waits, so the calling thread processes no messages while it waits.
-      time1 = CSng(Timer)
+      time1 = CSng(DateAndTime.Timer)
 recalcDelay:
-      time2 = CSng(Timer)
+      time2 = CSng(DateAndTime.Timer)
       ' Timer restarts at midnight, so adding 86400 keeps a wait that crosses midnight going.
       If time2 < time1 - 1 Then time2 = time2 + 86400
       If time2 < time1 + d Then GoTo recalcDelay
@@ -435,7 +436,7 @@ recalcDelay:
 
       ' T is in Julian centuries of 36525 days and is zero at the J2000 epoch. For that instant,
       ' mon is 10, yr is 1999, and 0.5 + 1 + 306 + 8400 - 8707.5 = 0.
-      T = (Midnight.ToOADate - Int(Midnight.ToOADate) + Day(Midnight) + Int(30.6 * mon + 0.5) + Int(365.25 * (yr - 1976)) - 8707.5) / 36525
+      T = (Midnight.ToOADate - Int(Midnight.ToOADate) + DateAndTime.Day(Midnight) + Int(30.6 * mon + 0.5) + Int(365.25 * (yr - 1976)) - 8707.5) / 36525
       ' M is the sun's mean anomaly, eps the equation of centre, L the mean longitude and Alpha
       ' the reduction to the equator, all in degrees.
       M = 357.528 + 35999.05 * T
