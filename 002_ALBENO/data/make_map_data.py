@@ -7,14 +7,14 @@ as packed in the npm package world-atlas 2.0.2 (land-110m.json, TopoJSON).
                          with ";" are comments. A ring's longitudes run on across 180 (so they may
                          lie a little outside -180..180) and a ring round a pole is closed through
                          it. It fits modPublic's Map(1, 8243) and mapindex(282).
-  world.10min.elevation  1081 rows (90N to 90S) x 2161 columns (180W to 180E), one Int16
+  world.10min.elevation  (written gzip'd as world.10min.elevation.gz) 1081 rows (90N to 90S) x 2161 columns (180W to 180E), one Int16
                          little-endian each, at 10-minute steps: LAND metres on land, SEA on sea.
                          There is no bathymetry here: every sea cell gets the same nominal depth.
 
 Usage: python3 make_map_data.py [land-110m.json] [output folder]
 Without a file it runs `npm pack world-atlas@2.0.2` in a temporary folder and reads the file from it.
 """
-import json, math, os, subprocess, sys, tarfile, tempfile
+import gzip, json, math, os, subprocess, sys, tarfile, tempfile
 from array import array
 
 LAND, SEA = 1, -4000   # nominal height of land and depth of sea, metres
@@ -100,7 +100,7 @@ def write_elevation(all_rings, path):
         grid.extend(cells)
     if sys.byteorder == "big":
         grid.byteswap()
-    with open(path, "wb") as f:
+    with gzip.GzipFile(path, "wb", mtime=0) as f:   # kept gzip'd; the build unpacks it
         f.write(grid.tobytes())
 
 
@@ -109,7 +109,7 @@ def main():
     out = sys.argv[2] if len(sys.argv) > 2 else os.path.join(here, "..", "src")
     all_rings = list(rings(load_topojson(sys.argv[1] if len(sys.argv) > 1 else None)))
     write_coast(all_rings, os.path.join(out, "world.110m.coast"))
-    write_elevation(all_rings, os.path.join(out, "world.10min.elevation"))
+    write_elevation(all_rings, os.path.join(out, "world.10min.elevation.gz"))
     print(len(all_rings), "rings,", sum(len(p) for _, p in all_rings), "points")
 
 

@@ -350,12 +350,13 @@ Public Class frmKalmanInterface
                     LocHeader.KFTrackEnabled = False
                 End If
                 ' Int16 indices cap the loop at 32767 messages; a larger Nloc overflows.
-                Dim tableIndex As Int16 = 0
+                ' The track's first row is the deploy position when GetDataForKalman added one.
+                Dim tableIndex As Int16 = If(System.Math.Abs(LocHeader.Deploy.Lat) < 99, 1, 0)
                 Dim row As DataRow
                 For IIfor As Int16 = 0 To (LocHeader.Nloc - 1)
                     theDate = LocMessage(IIfor).MidSomething
                     If LocMessage(IIfor).Midnight Then theDate = theDate.AddHours(12)
-                    If LocMessage(IIfor).Rejected Or LocMessage(IIfor).UserRejected Then
+                    If LocMessage(IIfor).Rejected Or LocMessage(IIfor).UserRejected Or (LocMessage(IIfor).Dawn.SSTtime = DateTime.FromOADate(0) And LocMessage(IIfor).Dusk.SSTtime = DateTime.FromOADate(0)) Then
                         If isUKFSST Then
                             LocMessage(IIfor).UKFSST.Enabled = False
                         Else
@@ -366,8 +367,9 @@ Public Class frmKalmanInterface
                     lastDate = theDate
                     Try
                         ' Result rows are matched to messages by position only: one row per
-                        ' non-rejected message, in message order. When the table runs out, the
-                        ' Catch disables every remaining message, so a short table never leaves
+                        ' message GetDataForKalman sent (not rejected, with SST), in message
+                        ' order. When the table runs out, the Catch disables every remaining
+                        ' message, so a short table never leaves
                         ' stale positions enabled.
                         row = dataSet.Tables("MostProbTrack").Rows(tableIndex)
                     Catch

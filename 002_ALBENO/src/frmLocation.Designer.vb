@@ -22,10 +22,6 @@
 	Public WithEvents pctGraphLat As System.Windows.Forms.PictureBox
 	Public WithEvents pctPlotLatLon As System.Windows.Forms.PictureBox
 	Public WithEvents pctGraphLatLon As System.Windows.Forms.PictureBox
-	Public WithEvents chkRaw As System.Windows.Forms.CheckBox
-	Public WithEvents chkUserRejected As System.Windows.Forms.CheckBox
-	Public WithEvents chkRawActive As System.Windows.Forms.CheckBox
-	Public WithEvents chkRawPopup As System.Windows.Forms.CheckBox
 	Public WithEvents chkArgos As System.Windows.Forms.CheckBox
 	Public WithEvents chkKFTrack As System.Windows.Forms.CheckBox
 	Public WithEvents chkUKFSST As System.Windows.Forms.CheckBox
@@ -47,10 +43,6 @@
 		Me.pctGraphLat = New System.Windows.Forms.PictureBox()
 		Me.pctPlotLatLon = New System.Windows.Forms.PictureBox()
 		Me.pctGraphLatLon = New System.Windows.Forms.PictureBox()
-		Me.chkRaw = New System.Windows.Forms.CheckBox()
-		Me.chkUserRejected = New System.Windows.Forms.CheckBox()
-		Me.chkRawActive = New System.Windows.Forms.CheckBox()
-		Me.chkRawPopup = New System.Windows.Forms.CheckBox()
 		Me.chkArgos = New System.Windows.Forms.CheckBox()
 		Me.chkKFTrack = New System.Windows.Forms.CheckBox()
 		Me.chkUKFSST = New System.Windows.Forms.CheckBox()
@@ -105,10 +97,6 @@
 		'
 		'tabLayers
 		'
-		Me.tabLayers.Controls.Add(Me.chkRaw)
-		Me.tabLayers.Controls.Add(Me.chkUserRejected)
-		Me.tabLayers.Controls.Add(Me.chkRawActive)
-		Me.tabLayers.Controls.Add(Me.chkRawPopup)
 		Me.tabLayers.Controls.Add(Me.chkArgos)
 		Me.tabLayers.Controls.Add(Me.chkKFTrack)
 		Me.tabLayers.Controls.Add(Me.chkUKFSST)
@@ -183,81 +171,49 @@
 		Me.pctGraphLatLon.TabIndex = 0
 		Me.pctGraphLatLon.TabStop = False
 		'
-		'chkRaw
-		'
-		Me.chkRaw.Location = New System.Drawing.Point(20, 20)
-		Me.chkRaw.Name = "chkRaw"
-		Me.chkRaw.Size = New System.Drawing.Size(260, 22)
-		Me.chkRaw.TabIndex = 0
-		Me.chkRaw.Text = "Light-based positions"
-		'
-		'chkUserRejected
-		'
-		Me.chkUserRejected.Location = New System.Drawing.Point(20, 48)
-		Me.chkUserRejected.Name = "chkUserRejected"
-		Me.chkUserRejected.Size = New System.Drawing.Size(260, 22)
-		Me.chkUserRejected.TabIndex = 1
-		Me.chkUserRejected.Text = "User-rejected positions"
-		'
-		'chkRawActive
-		'
-		Me.chkRawActive.Location = New System.Drawing.Point(20, 76)
-		Me.chkRawActive.Name = "chkRawActive"
-		Me.chkRawActive.Size = New System.Drawing.Size(260, 22)
-		Me.chkRawActive.TabIndex = 2
-		Me.chkRawActive.Text = "Current message"
-		'
-		'chkRawPopup
-		'
-		Me.chkRawPopup.Location = New System.Drawing.Point(20, 104)
-		Me.chkRawPopup.Name = "chkRawPopup"
-		Me.chkRawPopup.Size = New System.Drawing.Size(260, 22)
-		Me.chkRawPopup.TabIndex = 3
-		Me.chkRawPopup.Text = "Deploy and pop-up/recovery"
-		'
 		'chkArgos
 		'
 		Me.chkArgos.Enabled = False
-		Me.chkArgos.Location = New System.Drawing.Point(20, 144)
+		Me.chkArgos.Location = New System.Drawing.Point(20, 20)
 		Me.chkArgos.Name = "chkArgos"
 		Me.chkArgos.Size = New System.Drawing.Size(260, 22)
-		Me.chkArgos.TabIndex = 4
+		Me.chkArgos.TabIndex = 0
 		Me.chkArgos.Text = "Imported Argos track"
 		'
 		'chkKFTrack
 		'
 		Me.chkKFTrack.Enabled = False
-		Me.chkKFTrack.Location = New System.Drawing.Point(20, 172)
+		Me.chkKFTrack.Location = New System.Drawing.Point(20, 48)
 		Me.chkKFTrack.Name = "chkKFTrack"
 		Me.chkKFTrack.Size = New System.Drawing.Size(260, 22)
-		Me.chkKFTrack.TabIndex = 5
+		Me.chkKFTrack.TabIndex = 1
 		Me.chkKFTrack.Text = "KFTrack"
 		'
 		'chkUKFSST
 		'
 		Me.chkUKFSST.Enabled = False
-		Me.chkUKFSST.Location = New System.Drawing.Point(20, 200)
+		Me.chkUKFSST.Location = New System.Drawing.Point(20, 76)
 		Me.chkUKFSST.Name = "chkUKFSST"
 		Me.chkUKFSST.Size = New System.Drawing.Size(260, 22)
-		Me.chkUKFSST.TabIndex = 6
+		Me.chkUKFSST.TabIndex = 2
 		Me.chkUKFSST.Text = "UKFSST"
 		'
 		'chkTrackit
 		'
 		Me.chkTrackit.Enabled = False
-		Me.chkTrackit.Location = New System.Drawing.Point(20, 228)
+		Me.chkTrackit.Location = New System.Drawing.Point(20, 104)
 		Me.chkTrackit.Name = "chkTrackit"
 		Me.chkTrackit.Size = New System.Drawing.Size(260, 22)
-		Me.chkTrackit.TabIndex = 7
+		Me.chkTrackit.TabIndex = 3
 		Me.chkTrackit.Text = "Trackit"
 		'
 		'chkTrackitSST
 		'
 		Me.chkTrackitSST.Enabled = False
-		Me.chkTrackitSST.Location = New System.Drawing.Point(20, 256)
+		Me.chkTrackitSST.Location = New System.Drawing.Point(20, 132)
 		Me.chkTrackitSST.Name = "chkTrackitSST"
 		Me.chkTrackitSST.Size = New System.Drawing.Size(260, 22)
-		Me.chkTrackitSST.TabIndex = 8
+		Me.chkTrackitSST.TabIndex = 4
 		Me.chkTrackitSST.Text = "Trackit with SST"
 		'
 		'cmdAbort

@@ -369,10 +369,6 @@ Friend Class frmLocation
 	''' </summary>
 	Private Sub ShowLayers()
 		With LocHeader
-			chkRaw.Checked = .RawDisplayed
-			chkUserRejected.Checked = .UserRejectedDisplayed
-			chkRawActive.Checked = .RawActiveDisplayed
-			chkRawPopup.Checked = .RawPopupDisplayed
 			chkArgos.Enabled = .ExtArgosEnabled : chkArgos.Checked = .ExtArgosDisplayed
 			chkKFTrack.Enabled = .KFTrackEnabled : chkKFTrack.Checked = .KFTrackDisplayed
 			chkUKFSST.Enabled = .UKFSSTEnabled : chkUKFSST.Checked = .UKFSSTDisplayed
@@ -381,11 +377,7 @@ Friend Class frmLocation
 		End With
 	End Sub
 
-	Private Sub chkLayer_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkRaw.CheckedChanged, chkUserRejected.CheckedChanged, chkRawActive.CheckedChanged, chkRawPopup.CheckedChanged, chkArgos.CheckedChanged, chkKFTrack.CheckedChanged, chkUKFSST.CheckedChanged, chkTrackit.CheckedChanged, chkTrackitSST.CheckedChanged
-		If sender Is chkRaw Then LocHeader.RawDisplayed = chkRaw.Checked
-		If sender Is chkUserRejected Then LocHeader.UserRejectedDisplayed = chkUserRejected.Checked
-		If sender Is chkRawActive Then LocHeader.RawActiveDisplayed = chkRawActive.Checked
-		If sender Is chkRawPopup Then LocHeader.RawPopupDisplayed = chkRawPopup.Checked
+	Private Sub chkLayer_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkArgos.CheckedChanged, chkKFTrack.CheckedChanged, chkUKFSST.CheckedChanged, chkTrackit.CheckedChanged, chkTrackitSST.CheckedChanged
 		If sender Is chkArgos Then LocHeader.ExtArgosDisplayed = chkArgos.Checked
 		If sender Is chkKFTrack Then LocHeader.KFTrackDisplayed = chkKFTrack.Checked
 		If sender Is chkUKFSST Then LocHeader.UKFSSTDisplayed = chkUKFSST.Checked
@@ -538,6 +530,7 @@ Friend Class frmLocation
 		Do Until EOF(h)
 			s = LineInput(h)
 			If ReadNumber(GetSubString(s, findCol(Header, "mptlat")), Lat) And ReadNumber(GetSubString(s, findCol(Header, "mptlon")), Lon) Then
+				vLat = 0 : vLon = 0
 				ReadNumber(GetSubString(s, findCol(Header, "varlat")), vLat)
 				ReadNumber(GetSubString(s, findCol(Header, "varlon")), vLon)
 				k.Enabled = True
