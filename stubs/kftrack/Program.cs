@@ -9,7 +9,7 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 
-namespace KFTrackStandIn
+namespace KFilterStandIn
 {
     static class Program
     {
@@ -49,35 +49,13 @@ namespace KFTrackStandIn
             List<int> written = Enumerable.Range(0, 7).ToList();
             if (varFlag == 1) written.AddRange(new[] { 7, 8 });
             if (varFlag == 3) written.Add(9);
-            int nActive = written.Count(i => active[i]);
 
-            double nll = NegLogLikelihood(dates, lon, lat, init[0], init[1], init[2], init[5], init[6]);
+            double nll = TrackFigures.NegLogLikelihood(dates, lon, lat, init[0], init[1], init[2], init[5], init[6]);
             Console.WriteLine("Negative log likelihood at the initial values: " + nll.ToString("R", ci));
+            TrackFigures.WriteParAndStd("kftrack", names, written, active, init, nll, n);
 
-            // No minimisation is run, so the parameters are reported as they stand with no gradient left.
-            using (StreamWriter par = new StreamWriter("kftrack.par"))
-            {
-                par.Write("# Number of parameters = " + nActive + "  Objective function value = "
-                    + nll.ToString("R", ci) + "  Maximum gradient component = 0\n");
-                foreach (int i in written)
-                    par.Write("# " + names[i] + ":\n" + init[i].ToString("R", ci) + "\n");
-            }
-            // Standard deviations of the active parameters: each value over the square root of the
-            // number of steps between positions.
-            double root = Math.Sqrt(Math.Max(n - 1, 1));
-            using (StreamWriter std = new StreamWriter("kftrack.std"))
-            {
-                std.Write(" index   name   value      std.dev\n");
-                int index = 1;
-                foreach (int i in written.Where(i => active[i]))
-                    std.Write("    " + index++ + "   " + names[i] + "   " + init[i].ToString("R", ci) + "   "
-                        + (Math.Abs(init[i]) / root).ToString("R", ci) + "\n");
-            }
-
-            // Variances of the positions: half the (co)variance of the steps between positions, in
-            // degrees squared, and zero at a position the dat file marks as known.
-            double[] dLon = Steps(lon), dLat = Steps(lat);
-            double p11 = Covariance(dLon, dLon) / 2, p12 = Covariance(dLon, dLat) / 2, p22 = Covariance(dLat, dLat) / 2;
+            // Variances of the positions, zero at a position the dat file marks as known.
+            double[] variances = TrackFigures.PositionVariances(lon, lat);
             string mptName = "mpt_" + string.Concat(active.Take(7).Select(a => a ? "1" : "0"))
                 + (varFlag == 1 ? "1" : "0") + (varFlag == 2 ? "1" : "0") + ".dat";
             using (StreamWriter mpt = new StreamWriter(mptName))
@@ -88,7 +66,7 @@ namespace KFTrackStandIn
                 for (int i = 0; i < n; i++)
                 {
                     bool known = (i == 0 && fixFirst) || (i == n - 1 && fixLast);
-                    double[] p = known ? new double[4] : new[] { p11, p12, p12, p22 };
+                    double[] p = known ? new double[4] : variances;
                     mpt.Write((int)(dates[i] - dates[0]).TotalDays + " " + dates[i].ToString("M/d/yyyy", ci)
                         + " " + lon[i].ToString("R", ci) + " " + lat[i].ToString("R", ci) + " "
                         + string.Join(" ", p.Select(v => v.ToString("R", ci))) + " "
@@ -97,38 +75,6 @@ namespace KFTrackStandIn
             }
             Console.WriteLine("Wrote kftrack.par, kftrack.std and " + mptName + ".");
             return 0;
-        }
-
-        /// <summary>
-        /// A random walk with drift (u, v nm/day) and diffusion D (nm^2/day), each position seen with
-        /// errors sx, sy (degrees): the negative log likelihood of the steps between positions.
-        /// </summary>
-        static double NegLogLikelihood(List<DateTime> dates, List<double> lon, List<double> lat,
-            double u, double v, double d, double sx, double sy)
-        {
-            double nll = 0;
-            for (int i = 1; i < lon.Count; i++)
-            {
-                double dt = (dates[i] - dates[i - 1]).TotalDays;
-                double cos = Math.Cos((lat[i] + lat[i - 1]) * Math.PI / 360);
-                double rx = (lon[i] - lon[i - 1]) * 60 * cos - u * dt, ry = (lat[i] - lat[i - 1]) * 60 - v * dt;
-                double vx = 2 * d * dt + 2 * Math.Pow(60 * sx * cos, 2), vy = 2 * d * dt + 2 * Math.Pow(60 * sy, 2);
-                if (vx > 0 && vy > 0)
-                    nll += 0.5 * (Math.Log(2 * Math.PI * vx) + rx * rx / vx + Math.Log(2 * Math.PI * vy) + ry * ry / vy);
-            }
-            return nll;
-        }
-
-        static double[] Steps(List<double> x)
-        {
-            return Enumerable.Range(1, Math.Max(x.Count - 1, 0)).Select(i => x[i] - x[i - 1]).ToArray();
-        }
-
-        static double Covariance(double[] a, double[] b)
-        {
-            if (a.Length < 2) return 0;
-            double ma = a.Average(), mb = b.Average();
-            return Enumerable.Range(0, a.Length).Sum(i => (a[i] - ma) * (b[i] - mb)) / (a.Length - 1);
         }
     }
 }
