@@ -35,8 +35,6 @@ namespace KFilterExample
             // A run moves the current directory into the working folder, so the paths are made absolute first.
             string track = Path.GetFullPath(args[0]);
             string output = Path.GetFullPath(Path.GetFileNameWithoutExtension(track) + (args.Length > 1 ? "-ukfsst" : "-kftrack"));
-            // The runs expect the working folder's parent to exist, as an installation leaves it.
-            Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + @"\SyneNia\UKFSSTDriver");
             if (args.Length > 1)
             {
                 UKFSSTParams result;

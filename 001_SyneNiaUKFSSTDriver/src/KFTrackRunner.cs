@@ -487,6 +487,7 @@ namespace SyneNia.UKFSSTDriver
 
                 //Make an empty folder in the %appdata% Working directory.
                 string workingFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + @"\SyneNia\UKFSSTDriver";
+                Directory.CreateDirectory(workingFolder);
                 Directory.SetCurrentDirectory(workingFolder);
                 workingFolder += @"\WorkingFolder";
                 try

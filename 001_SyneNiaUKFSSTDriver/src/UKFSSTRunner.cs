@@ -301,6 +301,7 @@ namespace SyneNia.UKFSSTDriver
 
                 //Get WorkingFolder
                 string folder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\SyneNia\\UKFSSTDriver";
+                Directory.CreateDirectory(folder);
                 Directory.SetCurrentDirectory(folder);
                 folder = folder + "\\WorkingFolder";
                 try

@@ -55,7 +55,6 @@ public class KFTrackRunTests
     [Fact]
     public void KFTrackRunFillsBothTracksAndReturnsTheParFileParameters()
     {
-        Directory.CreateDirectory(driverFolder);
         Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
         KFTrackParam init = new KFTrackParam();
         init.D = 150;

@@ -32,7 +32,7 @@ Public Class Graph
     ''' Scale fields.
     ''' </summary>
     Public Sub New(ByVal p As PictureBox)
-        bm = New Bitmap(p.Width, p.Height, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+        bm = New Bitmap(p.Width, p.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
         pb = p
         pb.Image = bm
         gr = System.Drawing.Graphics.FromImage(bm)
@@ -50,7 +50,7 @@ Public Class Graph
     ''' </summary>
     Public Sub Resize()
         bm = Nothing
-        bm = New Bitmap(pb.Width, pb.Height, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+        bm = New Bitmap(pb.Width, pb.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
         pb.Image = bm
         gr = System.Drawing.Graphics.FromImage(bm)
         gr.Clear(pb.BackColor)

@@ -51,6 +51,8 @@ Partial Module modPublic
                   p = .KFtrack
                Case "UKFSST"
                   p = .UKFSST
+                  ' The UKFSST results carry no date of their own: they take their message's.
+                  p.TimeDate = If(.Midnight, .MidSomething, .MidSomething.AddHours(12))
                Case Else
                   If name = "Trackit" Then
                      t = IIf(.Midnight, .Dusk.Trackit, .Dawn.Trackit)
