@@ -1,13 +1,16 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>A light-location file processed once by ALBENO.exe -DAPBATCH, for the tests of this class.</summary>
+''' <summary>A light-location file processed once by ALBENO.exe -DAPBATCH, for the tests of this class. The
+''' terms of use are accepted first, in a session started as a user starts it.</summary>
 Public Class ProcessedTrack
     Public ReadOnly Folder As String = AlbenoRun.NewFolder()
     Public ReadOnly Rows As Integer = LightLocFile.Write(Path.Combine(Folder, "tag.wcll"))
     Public ReadOnly Wcg2 As String = Path.Combine(Folder, "tag.wcg2")
 
     Public Sub New()
+        Using New GpeSession()
+        End Using
         AlbenoRun.Run("-DAPBATCH " & Path.Combine(Folder, "tag.wcll"))
     End Sub
 End Class
