@@ -113,9 +113,6 @@ namespace SyneNia.UKFSSTDriver
                     log.Debug("Creating KFTrack filter.");
 
                     runner = new KFTrackRunner();
-                    // The caller's parameters are replaced with defaults here, so the values
-                    // passed in for KFTrack are never used.
-                    init = new KFTrackParam();
                     ds = new DataSet("KFTrackResults");
                     break;
                 default:

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.IO;
 using System.Windows.Forms;
@@ -114,5 +115,37 @@ public class KFTrackRunTests
         Assert.Equal(new[] { true, true, false, true, false, false, true },
             new[] { param.UActive, param.VActive, param.DActive, param.BXActive, param.BYActive, param.SXActive, param.SYActive });
         Assert.Equal(KFilterParam.DAILY, param.VarFlag);
+    }
+
+    // What an outside caller does through COM: the run starts from the caller's parameters, every
+    // callback reaches its subscriber, and the track is exported.
+    [Fact]
+    public void TheCOMClassRunsKFTrackFromTheCallersParametersAndExportsTheTrack()
+    {
+        Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
+        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        string track = Path.Combine(dir, "track.csv");
+        File.WriteAllText(track, "Date,Longitude,Latitude\n3/1/2010,200.5,20.25\n3/3/2010,201,21\n3/5/2010,201.75,21.5\n");
+        KFilterCOMClass com = new KFilterCOMClass();
+        List<string> calls = new List<string>();
+        com.ReportErrorCB += m => calls.Add("error " + m);
+        com.ProgressReportCB += (r, step, max) => calls.Add("progress");
+        com.OperationSuccessCB += () => calls.Add("success");
+        com.ReportCB += r => calls.Add("report");
+        com.AddLayerCB += () => calls.Add("add");
+        com.RemoveLayerCB += () => calls.Add("remove");
+        com.ProcessAbortedCB += () => calls.Add("aborted");
+        KFTrackParam result;
+
+        Assert.Equal(0, com.RunKFTrackFilter(track, new KFTrackParam { D = 345 }, out result, Path.Combine(dir, "t.kml"), Path.Combine(dir, "t.csv")));
+
+        Assert.Equal(345, result.D);
+        Assert.Contains("success", calls);
+        Assert.DoesNotContain(calls, c => c.StartsWith("error"));
+        string[] csv = File.ReadAllLines(Path.Combine(dir, "t.csv"));
+        Assert.Equal(5, csv.Length);
+        Assert.Contains("201.75", csv[4]);
+        Assert.True(File.Exists(Path.Combine(dir, "t.kml")));
     }
 }
