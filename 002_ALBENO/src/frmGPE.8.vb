@@ -347,7 +347,7 @@ Partial Friend Class frmGPE
             ' menus even when invoked by DAP.
             Operand = (GetKeyState(System.Windows.Forms.Keys.ShiftKey) And &H1000) <> 0
             mnuLoadDAP.Visible = Not InvokedByDAP
-            mnuLoadDAPretriever.Visible = Not InvokedByDAP
+            mnuLoadDAPretriever.Visible = Not InvokedByDAP And RetrieverProject <> ""
             mnuFileLoad.Visible = Not InvokedByDAP
             mnuFileSave.Visible = Operand Or Not InvokedByDAP
             mnuFileSaveAs.Visible = Operand Or Not InvokedByDAP
