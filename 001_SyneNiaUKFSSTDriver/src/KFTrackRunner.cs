@@ -193,8 +193,7 @@ namespace SyneNia.UKFSSTDriver
             {
                 log.Error("Error occurred when parsing output files from KFtrack.exe", ex);
                 Error = "Error occurred when parsing output files from KFtrack.exe" + Environment.NewLine + ex.Message;
-                // This returns with param already assigned, so the caller cannot rely on a null
-                // param to detect this failure.
+                param = null;
                 return;
             }
             log.Info("Creating SST table.");

@@ -180,8 +180,7 @@ namespace SyneNia.UKFSSTDriver
         }
 
         /// <summary>
-        /// Copies every base field except DerivativePenalty, which keeps its default of 0 after the
-        /// copy.
+        /// Copies every base field.
         /// </summary>
         protected KFilterParam(KFilterParam copy)
         {
@@ -224,6 +223,7 @@ namespace SyneNia.UKFSSTDriver
             this.B0StdDev = copy.B0StdDev;
 
             this.VarFlag = copy.VarFlag;
+            this.DerivativePenalty = copy.DerivativePenalty;
         }
 
         /// <summary>

@@ -59,6 +59,7 @@ public class KFTrackRunTests
         Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
         KFTrackParam init = new KFTrackParam();
         init.D = 150;
+        init.DerivativePenalty = 5;
         DataSet ds = Nominal(200.5, 20.25, 201, 21, 201.75, 21.5, 202.25, 22.5);
         KFilterParam param;
 
@@ -76,6 +77,7 @@ public class KFTrackRunTests
         Assert.True(param.NegLogLike > 0);
         Assert.True(param.Converges);
         Assert.Equal(150, param.D);
+        Assert.Equal(5, param.DerivativePenalty);
         Assert.Equal(0.001, param.A0);
         Assert.True(param.DStdDev > 0);
         Assert.True(File.Exists(workingFolder + @"\KFTrackParam.xml"));
@@ -92,6 +94,21 @@ public class KFTrackRunTests
 
         Assert.Null(param);
         Assert.Equal("No mpt_*.out file was found, application looking for mpt_001011110.dat", runner.Error);
+    }
+
+    [Fact]
+    public void OutputsThatCannotBeReadGiveNoParameters()
+    {
+        EmptyWorkingFolder();
+        File.WriteAllText(workingFolder + @"\mpt_001011110.dat", "#\n#\n#\n0 3/1/2010 200 20 0 0 0 0 200 20\n");
+        File.WriteAllText(workingFolder + @"\kftrack.par", "no header here\n");
+        KFTrackRunner runner = new KFTrackRunner();
+        KFilterParam param;
+
+        runner.Import("", new KFTrackParam(), out param, Nominal(200, 20));
+
+        Assert.Null(param);
+        Assert.Contains("There was an error in the par file.", runner.Error);
     }
 
     // Import finds the file named from the parameter set's switches; with no parameters and no saved
