@@ -425,7 +425,7 @@ Partial Friend Class frmGPE
                     pctPlot.Tag = il + 1
                     Call PointInfo(il, True) 'info on light level point
                     Exit Sub
-                ElseIf System.Math.Abs(Y - gPlot.ScaleY(LocMessage(CLoc).Dusk.Depth(il) + 40)) / 2 < 2 Then
+                ElseIf System.Math.Abs(Y - gPlot.ScaleY((LocMessage(CLoc).Dusk.Depth(il) + 40) / 2)) < 2 Then
                     pctPlot.Cursor = CustomCursor
                     pctPlot.Tag = -(il + 1)
                     Call PointInfo(CShort(-il), True) 'info on depth point
@@ -438,7 +438,7 @@ Partial Friend Class frmGPE
                     pctPlot.Tag = il + 13
                     Call PointInfo(il, False) 'info on light level point
                     Exit Sub
-                ElseIf System.Math.Abs(Y - gPlot.ScaleY(LocMessage(CLoc).Dawn.Depth(il) + 40)) / 2 < 2 Then
+                ElseIf System.Math.Abs(Y - gPlot.ScaleY((LocMessage(CLoc).Dawn.Depth(il) + 40) / 2)) < 2 Then
                     pctPlot.Cursor = CustomCursor
                     pctPlot.Tag = -(il + 13)
                     Call PointInfo(CShort(-il), False) 'info on depth point

@@ -35,8 +35,8 @@ Partial Friend Class frmGPE
             LocMessage(CLoc).Rejected = False
             LocMessage(CLoc).UserRejected = False
 
-            If LocMessage(CLoc).Comments.Trim = "Message manually rejected" Then       'was set to get beyond validate message stage
-                LocMessage(CLoc).Comments = ""
+            If LocMessage(CLoc).SysComments.Trim = "Message manually rejected" Then       'was set to get beyond validate message stage
+                LocMessage(CLoc).SysComments = ""
             End If
 
             'Hide the row

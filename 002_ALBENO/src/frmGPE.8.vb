@@ -41,10 +41,10 @@ Partial Friend Class frmGPE
         ReDim Preserve LatU(gn - 1)
         Array.Sort(LatMSD)
         ' gn * 0.9 is rounded to an integer index with banker's rounding, e.g. gn = 20 gives index
-        ' 18 and gn = 15 gives 13.5, which rounds to 14.
-        LocHeader.Filter.MaxLatMSD = LatMSD(gn * 0.9)
+        ' 18 and gn = 15 gives 13.5, which rounds to 14; with fewer than 5 values it is the last one.
+        LocHeader.Filter.MaxLatMSD = LatMSD(Math.Min(CInt(gn * 0.9), gn - 1))
         Array.Sort(LatU)
-        LocHeader.Filter.MaxLatU = LatU(gn * 0.9)
+        LocHeader.Filter.MaxLatU = LatU(Math.Min(CInt(gn * 0.9), gn - 1))
         Erase LatMSD
         Erase LatU
 

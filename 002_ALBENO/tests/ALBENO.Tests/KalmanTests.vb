@@ -17,9 +17,7 @@ Public Class KalmanTests
 
     <Fact>
     Public Sub KFTrackRunStartsFromTheEditedValuesAndGivesEachMessageItsPosition()
-        ' What the driver's installer and its first run leave: its folder and the program's path.
-        Dim driverFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "SyneNia", "UKFSSTDriver")
-        Directory.CreateDirectory(driverFolder)
+        ' The program's path, as the driver's first run asks for it.
         Dim settings As Configuration.ApplicationSettingsBase = Type.GetType("SyneNia.UKFSSTDriver.Properties.Settings, SyneNia.UKFSSTDriver").GetProperty("Default").GetValue(Nothing)
         settings("KFTrackExeFile") = Path.Combine(AlbenoRun.Folder, "kftrack.exe")
         Using gpe As New GpeSession()
@@ -44,7 +42,7 @@ Public Class KalmanTests
             Loop
             Assert.StartsWith("Convergence criteria was met", k.lblResults.Text)
             ' The initial values line of the program's input: u, v, then D.
-            Assert.Contains(vbLf & "  0" & vbTab & "0" & vbTab & "345" & vbTab, File.ReadAllText(Path.Combine(driverFolder, "WorkingFolder", "kftrack.dat")))
+            Assert.Contains(vbLf & "  0" & vbTab & "0" & vbTab & "345" & vbTab, File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "SyneNia", "UKFSSTDriver", "WorkingFolder", "kftrack.dat")))
             Assert.True(ALBENO.modPublic.LocHeader.KFTrackEnabled)
             For i As Integer = 0 To ALBENO.modPublic.LocHeader.Nloc - 1
                 Dim sent As Boolean = i >= 2 And Not (m(i).Rejected Or m(i).UserRejected)
