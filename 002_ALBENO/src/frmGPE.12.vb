@@ -360,7 +360,7 @@ ExitFromLoad:
         Redraw(False, False, 0)
 
         For i = 0 To LocHeader.Nloc - 1
-            If (LocMessage(i).Rejected = False) And (LocMessage(i).UserRejected = True) Then
+            If (LocMessage(i).Rejected = False) And (LocMessage(i).UserRejected = False) Then
                 If LocMessage(i).LatProcessed = False Then
                     Exit Sub
                 End If

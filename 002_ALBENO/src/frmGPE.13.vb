@@ -418,7 +418,7 @@ Exit_Load:
 
         ' Save values for LatCal, LocalLocations
         formatter.Serialize(fs, LatCal)
-        If LocalLocations IsNot Nothing Then
+        If LocHeader.ExtArgosEnabled AndAlso LocalLocations IsNot Nothing Then
             formatter.Serialize(fs, LocalLocations)
         End If
         If LocHeader.KFTrackEnabled Then
@@ -470,7 +470,7 @@ Exit_Load:
 
         End With    ' CDSave
 
-        InputFileTitle = Strings.Left(wcgFile, Len(wcgFile) - 4)
+        InputFileTitle = Strings.Left(wcgFile, Len(wcgFile) - 5)
 
         Call mnuFileSave_Click(Me, Nothing)
 

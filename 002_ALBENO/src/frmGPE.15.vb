@@ -364,7 +364,7 @@ exit_sokay:
                 bf.Serialize(fs, LocMessage(I))
             Next I
             bf.Serialize(fs, LatCal)
-            If LocalLocations IsNot Nothing Then bf.Serialize(fs, LocalLocations)
+            If LocHeader.ExtArgosEnabled AndAlso LocalLocations IsNot Nothing Then bf.Serialize(fs, LocalLocations)
             fs.Close()
             bf = Nothing
             fs = Nothing

@@ -355,8 +355,10 @@ Public Class frmKalmanInterface
                 Dim row As DataRow
                 For IIfor As Int16 = 0 To (LocHeader.Nloc - 1)
                     theDate = LocMessage(IIfor).MidSomething
-                    If LocMessage(IIfor).Midnight Then theDate = theDate.AddHours(12)
-                    If LocMessage(IIfor).Rejected Or LocMessage(IIfor).UserRejected Or (LocMessage(IIfor).Dawn.SSTtime = DateTime.FromOADate(0) And LocMessage(IIfor).Dusk.SSTtime = DateTime.FromOADate(0)) Then
+                    If Not LocMessage(IIfor).Midnight Then theDate = theDate.AddHours(12)
+                    If LocMessage(IIfor).Rejected Or LocMessage(IIfor).UserRejected Or (LocMessage(IIfor).Dawn.SSTtime = DateTime.FromOADate(0) And LocMessage(IIfor).Dusk.SSTtime = DateTime.FromOADate(0)) _
+                        Or (System.Math.Abs(LocHeader.Deploy.Lat) < 99 And theDate.Date < LocHeader.Deploy.TimeDate.Date) _
+                        Or (System.Math.Abs(LocHeader.Popup.Lat) < 99 And theDate.Date > LocHeader.Popup.TimeDate.Date) Then
                         If isUKFSST Then
                             LocMessage(IIfor).UKFSST.Enabled = False
                         Else
@@ -367,9 +369,9 @@ Public Class frmKalmanInterface
                     lastDate = theDate
                     Try
                         ' Result rows are matched to messages by position only: one row per
-                        ' message GetDataForKalman sent (not rejected, with SST), in message
-                        ' order. When the table runs out, the Catch disables every remaining
-                        ' message, so a short table never leaves
+                        ' message GetDataForKalman sent (not rejected, with SST, between deploy
+                        ' and popup), in message order. When the table runs out, the Catch
+                        ' disables every remaining message, so a short table never leaves
                         ' stale positions enabled.
                         row = dataSet.Tables("MostProbTrack").Rows(tableIndex)
                     Catch

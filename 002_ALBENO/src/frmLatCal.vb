@@ -56,9 +56,9 @@ Friend Class frmLatCal
                 Exit For
             End If
         Next j
-		' The header reports Argos data but none is usable, so quality-9 fixes are made from the
-		' deployment and pop-up positions. A latitude of 99 or more counts as no position.
-		If LocHeader.HasArgos And Not anyArgos Then
+		' No Argos fix is usable, so quality-9 fixes are made from the deployment and pop-up
+		' positions. A latitude of 99 or more counts as no position.
+		If Not anyArgos Then
 			If LocHeader.Deploy.Lat < 99 Then
                 For j = 0 To LocHeader.Nloc - 1
                     If LocMessage(j).Rejected = False Then
@@ -597,6 +597,7 @@ NoData:
 		' The fitted offset, slope and height become ZtoLLcoef(0..2), and the light-level floor
 		' becomes ZtoLLcoef(3).
 		LocHeader.LatCalibrated = True
+		frmGPE.LatIsCalibrated = True
         LocHeader.ZtoLLcoef(0) = co(0)
 		LocHeader.ZtoLLcoef(1) = co(1)
 		LocHeader.ZtoLLcoef(2) = co(2)
@@ -667,6 +668,7 @@ NoData:
         I = MsgBox("This will permanently remove all latitude calculations.  Continue?", MsgBoxStyle.YesNo, "Uncalibrate")
         If I = MsgBoxResult.No Then Exit Sub
         LocHeader.LatCalibrated = False
+        frmGPE.LatIsCalibrated = False
         With frmGPE
             With .flxMessage
                 .set_ColWidth(10, 0)
@@ -731,7 +733,7 @@ NoData:
         gLCGraph = New Graph(pctLCGraph)
         ' The snapshot is taken before any automatic calibration, so Cancel undoes that
         ' calibration too.
-        saveLatCal = LatCal
+        LatCal.CopyTo(saveLatCal)
         'Add proper labels to the axes
         Graphing.AxisBottom(gLCGraph, gLCPlot, "Zenith", 75, 110, 75, 5, False, False, False, False)
         Graphing.AxisLeft(gLCGraph, gLCPlot, "Light Level", 0, 255, 0, 50, False, False, False, False)
