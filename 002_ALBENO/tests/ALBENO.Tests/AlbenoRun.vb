@@ -20,7 +20,7 @@ Friend Module AlbenoRun
                 End If
             End Using
         Finally
-            If wm IsNot Nothing AndAlso Not wm.HasExited Then wm.Kill()
+            If wm IsNot Nothing AndAlso Not wm.HasExited Then wm.Kill() : wm.WaitForExit()
         End Try
     End Sub
 

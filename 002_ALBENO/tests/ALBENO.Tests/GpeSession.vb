@@ -39,7 +39,7 @@ Friend Class GpeSession
     Public Sub Dispose() Implements IDisposable.Dispose
         ALBENO.modPublic.Dirty = False
         Form.Close()
-        If wm IsNot Nothing AndAlso Not wm.HasExited Then wm.Kill()
+        If wm IsNot Nothing AndAlso Not wm.HasExited Then wm.Kill() : wm.WaitForExit()
         If madeCursor Then File.Delete(cursor)
     End Sub
 End Class
