@@ -18,6 +18,7 @@ Partial Module modPublic
       Dim p As Kalman
       Dim t As KalmanWithDate
       Dim i As Integer
+      Dim messageTime As Date
 
       If name = "Argos" Then
          If LocalLocations IsNot Nothing Then
@@ -37,6 +38,8 @@ Partial Module modPublic
       For i = 0 To LocHeader.Nloc - 1
          With LocMessage(i)
             If .Rejected Or .UserRejected Then Continue For
+            ' As in the CSV export, a midday is dated 12 hours after its MidSomething.
+            messageTime = If(.Midnight, .MidSomething, .MidSomething.AddHours(12))
             Select Case name
                Case "Unfiltered"
                   p = New Kalman
@@ -45,14 +48,13 @@ Partial Module modPublic
                   p.LatError = (.LatNorth - .LatSouth) / 2
                   p.Longitude = .Longitude
                   p.LongError = .LonSD
-                  ' As in the CSV export, a midday is dated 12 hours after its MidSomething.
-                  p.TimeDate = If(.Midnight, .MidSomething, .MidSomething.AddHours(12))
+                  p.TimeDate = messageTime
                Case "KFTrack"
                   p = .KFtrack
                Case "UKFSST"
                   p = .UKFSST
                   ' The UKFSST results carry no date of their own: they take their message's.
-                  p.TimeDate = If(.Midnight, .MidSomething, .MidSomething.AddHours(12))
+                  p.TimeDate = messageTime
                Case Else
                   If name = "Trackit" Then
                      t = IIf(.Midnight, .Dusk.Trackit, .Dawn.Trackit)
