@@ -258,12 +258,13 @@ namespace SyneNia.UKFSSTDriver
                 fileName = fileName.Replace(".out", ".txt");
             }
             else
-                if (fileName.ToLower().Contains(".gpe."))
+                if (Path.GetFileName(fileName).ToLower().Contains(".gpe."))
                 {
-                    // The copy and the new name use the lower-cased path, so the text driver reads
-                    // a lower-cased copy placed next to the original.
-                    File.Copy(fileName, fileName.ToLower().Replace(@"gpe.", "."), true);
-                    fileName = fileName.ToLower().Replace(@"gpe.", ".");
+                    // The text driver reads a copy placed next to the original, whose name alone is
+                    // lower-cased and stripped of "gpe.".
+                    string copy = Path.Combine(Path.GetDirectoryName(fileName), Path.GetFileName(fileName).ToLower().Replace(@"gpe.", "."));
+                    File.Copy(fileName, copy, true);
+                    fileName = copy;
                 }
 
             FileInfo fi = new FileInfo(fileName);

@@ -7,11 +7,11 @@ using Xunit;
 // Reads go through the ODBC text driver registered in $ODBCSYSINI/odbcinst.ini.
 public class ReadInputFileTests
 {
-    private static DataTable Read(string csv)
+    private static DataTable Read(string csv, string name = "track.csv")
     {
         string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-        Directory.CreateDirectory(dir);
-        string file = Path.Combine(dir, "track.csv");
+        string file = Path.Combine(dir, name);
+        Directory.CreateDirectory(Path.GetDirectoryName(file));
         File.WriteAllText(file, csv);
         DataSet ds = new DataSet();
         try { KFilterRunner.ReadInputFile(file, ds); }
@@ -37,5 +37,15 @@ public class ReadInputFileTests
         Assert.Equal(349.5, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_LONGITUDE]));
         Assert.Equal(20.25, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_LATITUDE]));
         Assert.Equal(18.5, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_SST]));
+    }
+
+    // A *.GPE.csv track is read through a copy beside it, also in a folder whose path has capitals.
+    [Fact]
+    public void AGpeTrackInAFolderWithCapitalsIsRead()
+    {
+        DataTable dt = Read("Date / Time,Longitude,Latitude,SST\n2005-03-15 04:35:00,-10.5,20.25,18.5\n", Path.Combine("Data", "Bluefin.GPE.csv"));
+
+        Assert.Equal(1, dt.Rows.Count);
+        Assert.Equal(20.25, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_LATITUDE]));
     }
 }
