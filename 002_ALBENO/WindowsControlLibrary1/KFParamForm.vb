@@ -77,7 +77,10 @@ Namespace SyneNia.UKFSSTInterface
             End Set
         End Property
 
-        ''' <summary>Hides the standard deviation column (for starting values, which have none).</summary>
+        ''' <summary>
+        ''' Hides the standard deviation column (for starting values, which have none); only then is
+        ''' "Start from last output" shown, as only starting values take it.
+        ''' </summary>
         Public Property HideStdDevCol As Boolean
             Get
                 Return mHideStdDev
@@ -140,6 +143,7 @@ Namespace SyneNia.UKFSSTInterface
 
         Private Sub ShowRows()
             stdHeader.Visible = Not mHideStdDev
+            btnUseLast.Visible = mHideStdDev
             For i As Integer = 0 To Names.Length - 1
                 For Each c As Control In rowControls(i)
                     c.Visible = (Engines(i) And EngineBit()) <> 0 AndAlso Not (mHideStdDev AndAlso c Is txtStdDev(i))

@@ -448,6 +448,15 @@ Namespace AxMSFlexGridLib
             RaiseEvent MouseMoveEvent(Me, New DMSFlexGridEvents_MouseMoveEvent())
         End Sub
 
+        ' The arrow keys are input keys, as for the real grid, so that they reach the form's KeyDown.
+        Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+            Select Case keyData And Keys.KeyCode
+                Case Keys.Up, Keys.Down, Keys.Left, Keys.Right
+                    Return True
+            End Select
+            Return MyBase.IsInputKey(keyData)
+        End Function
+
         Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
             MyBase.OnMouseWheel(e)
             ScrollTo(Math.Max(Fixed, Math.Min(Rows - 1, firstRow - Math.Sign(e.Delta) * 3)), firstCol)

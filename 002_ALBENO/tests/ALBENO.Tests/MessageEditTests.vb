@@ -1,6 +1,9 @@
+Imports System.Drawing
+Imports System.Windows.Forms
 Imports Xunit
 
-''' <summary>Rejecting and accepting a message by hand with the buttons beside the grid.</summary>
+''' <summary>Rejecting and accepting a message by hand with the buttons beside the grid, and moving
+''' between messages with the keys.</summary>
 Public Class MessageEditTests
     Implements IClassFixture(Of ProcessedTrack)
     Private ReadOnly Track As ProcessedTrack
@@ -29,6 +32,46 @@ Public Class MessageEditTests
             gpe.Form.cmdRejectMessage.PerformClick()
             Assert.True(m(2).UserRejected)
             Assert.False(m(2).Rejected)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs xdotool on the display inside a message loop, which (unlike DoEvents) hands keys to the
+    ''' focused control first, as the program's own loop does; the loop ends on the second tick of
+    ''' a 300 ms timer after xdotool has ended, when the window has handled what it sent.
+    ''' </summary>
+    Private Shared Sub XDoTool(ByVal args As String)
+        Using p As Process = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False}),
+              loopContext As New ApplicationContext(), poll As New Timer With {.Interval = 300}
+            Dim ticksAfter As Integer = 0
+            AddHandler poll.Tick, Sub()
+                                      If p.HasExited Then ticksAfter += 1
+                                      If ticksAfter = 2 Then loopContext.ExitThread()
+                                  End Sub
+            poll.Start()
+            Application.Run(loopContext)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ArrowKeysOnTheClickedGridMoveBetweenMessagesAndDeleteRejects()
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Track.Wcg2)
+            Dim grid As AxMSFlexGridLib.AxMSFlexGrid = gpe.Form.flxMessage
+            ' The messages whose rows the view shows (grid row r shows message r - 1).
+            Dim shown = Enumerable.Range(0, ALBENO.modPublic.LocHeader.Nloc).Where(Function(i) grid.RowHeight(i + 1) <> 0).ToList()
+            Dim pixelsPerTwip As Double = grid.CreateGraphics().DpiY / 1440
+            ' A click on the row of the second message shown, not the current one, makes it current.
+            Assert.NotEqual(shown(1), ALBENO.modPublic.CLoc)
+            Dim top As Integer = CInt(Enumerable.Range(0, shown(1) + 1).Sum(Function(r) grid.RowHeight(r)) * pixelsPerTwip)
+            Dim p As Point = grid.PointToScreen(New Point(40, top + CInt(grid.RowHeight(shown(1) + 1) * pixelsPerTwip / 2)))
+            XDoTool("mousemove " & p.X & " " & p.Y & " click 1")
+            Assert.Equal(shown(1), ALBENO.modPublic.CLoc)
+            XDoTool("key Down Down Up")
+            Assert.Equal(shown(2), ALBENO.modPublic.CLoc)
+            Assert.Equal(shown(2) + 1, grid.Row)
+            XDoTool("key Delete")
+            Assert.True(ALBENO.modPublic.LocMessage(shown(2)).UserRejected)
         End Using
     End Sub
 End Class

@@ -54,8 +54,12 @@ Public Class KFParamFormTests
             Assert.Equal(KFilterParam.SPECIFIED, p.VarFlag)
             Dim asked As Integer = 0
             AddHandler f.UseLastOutput, Sub(s, e) asked += 1
-            CType(f.Controls.Find("btnUseLastOutput", True)(0), Button).PerformClick()
+            Dim useLast As Button = CType(f.Controls.Find("btnUseLastOutput", True)(0), Button)
+            useLast.PerformClick()
             Assert.Equal(1, asked)
+            ' Returned parameters, shown with their std. dev., take no "Start from last output".
+            f.HideStdDevCol = False
+            Assert.False(useLast.Visible)
         End Using
     End Sub
 
