@@ -63,7 +63,7 @@ Public Class frmFilter
         If chkDeltaCC.Checked Then LocHeader.Filter.MaxDeltaCC = Convert.ToInt16(udDeltaCC.Value) Else LocHeader.Filter.MaxDeltaCC = 10000
         If chkLatMSD.Checked Then LocHeader.Filter.MaxLatMSD = Convert.ToInt16(udLatMSD.Value) Else LocHeader.Filter.MaxLatMSD = 10000
         If chkLatU.Checked Then LocHeader.Filter.MaxLatU = Convert.ToInt16(udLatU.Value) Else LocHeader.Filter.MaxLatU = 10000
-        frmGPE.LocationFilter()
+        frmGPE.LocationFilter(True)
         Me.Close()
     End Sub
 

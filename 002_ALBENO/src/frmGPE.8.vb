@@ -13,9 +13,10 @@ Partial Friend Class frmGPE
     ''' <summary>
     ''' Sets the latitude MSD and uncertainty cut-offs to the 90th percentile of the messages still
     ''' in play, then re-marks every non-rejected message against those cut-offs and the cloud-cover
-    ''' limit.
+    ''' limit. With StoredLimits (the filter dialog's OK) the cut-offs already in LocHeader.Filter
+    ''' are applied as they are.
     ''' </summary>
-    Sub LocationFilter()
+    Sub LocationFilter(Optional ByVal StoredLimits As Boolean = False)
 
         'selects filter parameters
         'filter is based on latitude MSD, & latitude uncertainty and cloud cover difference
@@ -27,6 +28,7 @@ Partial Friend Class frmGPE
         Dim I As Short
         Dim gn As Short
 
+        If StoredLimits Then GoTo ApplyLimits
         gn = 0
         For I = 0 To LocHeader.Nloc - 1
             ' Messages already rejected, or whose LatMSD is 9999 or more, do not count towards the
@@ -49,6 +51,7 @@ Partial Friend Class frmGPE
         Erase LatU
 
 
+ApplyLimits:
         'rejects locations based on filter parameters
         For I = 0 To LocHeader.Nloc - 1
             ' Only UserRejected is set or cleared here; messages with Rejected set keep their old

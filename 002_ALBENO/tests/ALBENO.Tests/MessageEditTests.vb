@@ -74,4 +74,36 @@ Public Class MessageEditTests
             Assert.True(ALBENO.modPublic.LocMessage(shown(2)).UserRejected)
         End Using
     End Sub
+
+    ''' <summary>Settings > Edit Filter Parameters: the dialog's values set by edit, then OK.</summary>
+    Private Shared Sub EditFilter(ByVal gpe As GpeSession, ByVal edit As Action(Of ALBENO.frmFilter))
+        Using ok As New Timer With {.Interval = 300}
+            AddHandler ok.Tick, Sub()
+                                    Dim f As ALBENO.frmFilter = Application.OpenForms.OfType(Of ALBENO.frmFilter)().FirstOrDefault(Function(x) x.Visible)
+                                    If f Is Nothing Then Exit Sub
+                                    ok.Stop()
+                                    edit(f)
+                                    f.cmdOK.PerformClick()
+                                End Sub
+            ok.Start()
+            gpe.Form.mnuSettingsFilter.PerformClick()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FilterDialogAppliesTheLatitudeErrorLimitTheUserSets()
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Track.Wcg2)
+            Dim m() As ALBENO.V4LocFormat = ALBENO.modPublic.LocMessage
+            Dim inPlay = Enumerable.Range(0, ALBENO.modPublic.LocHeader.Nloc).Where(Function(i) Not m(i).Rejected).ToList()
+            EditFilter(gpe, Sub(f)
+                                f.chkLatMSD.Checked = True
+                                f.udLatMSD.Value = 1
+                            End Sub)
+            Assert.All(inPlay, Sub(i) Assert.True(m(i).UserRejected And m(i).Comments.Contains("LatMSD > 1")))
+            EditFilter(gpe, Sub(f) f.chkLatMSD.Checked = False)
+            Assert.All(inPlay, Sub(i) Assert.DoesNotContain("LatMSD", m(i).Comments))
+            Assert.Contains(inPlay, Function(i) Not m(i).UserRejected)
+        End Using
+    End Sub
 End Class
