@@ -1010,6 +1010,33 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
         LblCoef2.Visible = False
     End Sub
 
+    ''' <summary>
+    ''' Hit-tests the crosses ShowCurve draws for the current tab's entry to set Tag and cursor for
+    ''' MouseDown: a dawn sample's index, or 12 plus a dusk sample's; "" off every cross.
+    ''' </summary>
+    Private Sub pctLCplot_MouseMove(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles pctLCplot.MouseMove
+        Dim i As Short
+        With LatCal.entries(tabLatCal.SelectedItem.Index - 1)
+            If .Index <> -1 Then
+                For i = 0 To LocHeader.nLL - 1
+                    ' A cross is hit within 3 pixels each way.
+                    If .Dawn.Enabled And System.Math.Abs(eventArgs.X - gLCPlot.ScaleX(.Dawn.zenith(i))) < 3 And System.Math.Abs(eventArgs.Y - gLCPlot.ScaleY(System.Math.Abs(.Dawn.LL(i)) + .Dawn.CloudCover + .CommonCloudCover)) < 3 Then
+                        pctLCplot.Cursor = frmGPE.CustomCursor
+                        pctLCplot.Tag = CStr(i)
+                        Exit Sub
+                    End If
+                    If .Dusk.Enabled And System.Math.Abs(eventArgs.X - gLCPlot.ScaleX(.Dusk.zenith(i))) < 3 And System.Math.Abs(eventArgs.Y - gLCPlot.ScaleY(System.Math.Abs(.Dusk.LL(i)) + .Dusk.CloudCover + .CommonCloudCover)) < 3 Then
+                        pctLCplot.Cursor = frmGPE.CustomCursor
+                        pctLCplot.Tag = CStr(i + 12)
+                        Exit Sub
+                    End If
+                Next i
+            End If
+        End With
+        pctLCplot.Cursor = Cursors.Cross
+        pctLCplot.Tag = ""
+    End Sub
+
     Private Sub tabLatCal_ClickEvent(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tabLatCal.ClickEvent
         If tabLatCal.Tag <> "" Then Exit Sub
         Dim I, J As Short
