@@ -2,6 +2,8 @@
  * advapi32 RegOpenKeyExA / RegQueryValueExA / RegCloseKey, shlwapi AssocQueryStringA and
  * user32 GetKeyState. Mono reaches them through <dllmap> entries in the config files of the
  * assemblies holding the imports. Strings are UTF-8 char*; parameter widths follow the imports. */
+#include <X11/Xlib.h>
+#include <X11/keysym.h>
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -12,6 +14,9 @@
 #define ERROR_SUCCESS 0
 #define ERROR_FILE_NOT_FOUND 2
 #define ERROR_INVALID_HANDLE 6
+#define ERROR_MORE_DATA 234
+#define REG_SZ 1
+#define VK_SHIFT 0x10
 #define S_OK 0u
 #define S_FALSE 1u
 #define E_POINTER 0x80004003u
@@ -46,21 +51,104 @@ int GetShortPathName(const char *path, char *shortPath, int shortPathLength)
     return (int)n;
 }
 
-/* No program on this machine writes registry keys, so no key opens. */
-int32_t RegOpenKeyExA(uint32_t hKey, const char *subKey, int32_t options, int32_t samDesired, uint32_t *phkResult)
+/* The registry is a text file named by WINAPI_REGISTRY, in the form regedit exports:
+ * "[HKEY_LOCAL_MACHINE\SOFTWARE\Vendor\Key]" section lines, then string values as
+ * @="default value" or "name"="value" (\\ and \" escaped). Key and value names are compared
+ * ignoring case. Only string (REG_SZ) values are read. An opened key is a handle into keys[]. */
+static const struct { uint32_t hKey; const char *name; } roots[] = {
+    {0x80000000u, "HKEY_CLASSES_ROOT"}, {0x80000001u, "HKEY_CURRENT_USER"},
+    {0x80000002u, "HKEY_LOCAL_MACHINE"}, {0x80000003u, "HKEY_USERS"}, {0x80000005u, "HKEY_CURRENT_CONFIG"}};
+#define MAX_KEYS 16
+#define FIRST_HANDLE 0x100u
+static char keys[MAX_KEYS][1024];
+
+static int opened(uint32_t hKey) { return hKey >= FIRST_HANDLE && hKey < FIRST_HANDLE + MAX_KEYS && keys[hKey - FIRST_HANDLE][0]; }
+
+/* Reads the quoted string that s starts at into out (unescaped); returns the character after it. */
+static char *quoted(char *s, char *out, size_t size)
 {
-    if (phkResult != NULL) *phkResult = 0;
-    return predefined(hKey) ? ERROR_FILE_NOT_FOUND : ERROR_INVALID_HANDLE;
+    size_t n = 0;
+    if (*s++ != '"') return NULL;
+    for (; *s && *s != '"'; s++) {
+        if (*s == '\\' && (s[1] == '\\' || s[1] == '"')) s++;
+        if (n + 1 < size) out[n++] = *s;
+    }
+    out[n] = '\0';
+    return *s == '"' ? s + 1 : NULL;
 }
 
-/* Only the predefined root keys are ever open, and they hold no values. */
+/* Finds the string value name (NULL: only whether the key exists) of key in the registry file;
+ * returns 1 when found, with the value in value. */
+static int lookup(const char *key, const char *name, char *value, size_t size)
+{
+    char line[4096], text[4096];
+    const char *file = getenv("WINAPI_REGISTRY");
+    int inKey = 0, found = 0;
+    FILE *f;
+
+    if (file == NULL || (f = fopen(file, "r")) == NULL) return 0;
+    while (!found && fgets(line, sizeof line, f) != NULL) {
+        char *s = line + (strncmp(line, "\xEF\xBB\xBF", 3) == 0 ? 3 : 0), *end;
+        s[strcspn(s, "\r\n")] = '\0';
+        if (*s == '[') {
+            if ((end = strrchr(s, ']')) != NULL) *end = '\0';
+            inKey = strcasecmp(s + 1, key) == 0;
+            found = inKey && name == NULL;
+        } else if (inKey && name != NULL) {
+            if (*s == '@') { text[0] = '\0'; end = s + 1; } else end = quoted(s, text, sizeof text);
+            if (end == NULL || *end != '=' || strcasecmp(text, name) != 0) continue;
+            found = quoted(end + 1, value, size) != NULL;
+        }
+    }
+    fclose(f);
+    return found;
+}
+
+/* Opens a key that the registry file holds, below one of the root keys. */
+int32_t RegOpenKeyExA(uint32_t hKey, const char *subKey, int32_t options, int32_t samDesired, uint32_t *phkResult)
+{
+    char key[1024];
+    const char *root = NULL;
+
+    if (phkResult != NULL) *phkResult = 0;
+    if (!predefined(hKey)) return ERROR_INVALID_HANDLE;
+    for (size_t r = 0; r < sizeof roots / sizeof roots[0]; r++)
+        if (roots[r].hKey == hKey) root = roots[r].name;
+    snprintf(key, sizeof key, "%s\\%s", root ? root : "", subKey ? subKey : "");
+    if (root == NULL || phkResult == NULL || !lookup(key, NULL, NULL, 0)) return ERROR_FILE_NOT_FOUND;
+    for (uint32_t i = 0; i < MAX_KEYS; i++)
+        if (!keys[i][0]) {
+            strcpy(keys[i], key);
+            *phkResult = FIRST_HANDLE + i;
+            return ERROR_SUCCESS;
+        }
+    return ERROR_FILE_NOT_FOUND;
+}
+
+/* A string value of an opened key: its type and size in bytes with the null, and the text when
+ * the buffer holds it. A buffer of size 0 is a size query, as the code's first call makes it. */
 int32_t RegQueryValueExA(uint32_t hKey, const char *valueName, int32_t reserved, int32_t *type, void *data, int32_t *cbData)
 {
-    return predefined(hKey) ? ERROR_FILE_NOT_FOUND : ERROR_INVALID_HANDLE;
+    char value[4096];
+    int32_t need;
+
+    if (!opened(hKey)) return predefined(hKey) ? ERROR_FILE_NOT_FOUND : ERROR_INVALID_HANDLE;
+    if (!lookup(keys[hKey - FIRST_HANDLE], valueName ? valueName : "", value, sizeof value)) return ERROR_FILE_NOT_FOUND;
+    need = (int32_t)strlen(value) + 1;
+    if (type != NULL) *type = REG_SZ;
+    if (data == NULL || cbData == NULL || *cbData == 0) {
+        if (cbData != NULL) *cbData = need;
+        return ERROR_SUCCESS;
+    }
+    if (*cbData < need) { *cbData = need; return ERROR_MORE_DATA; }
+    memcpy(data, value, need);
+    *cbData = need;
+    return ERROR_SUCCESS;
 }
 
 int32_t RegCloseKey(uint32_t hKey)
 {
+    if (opened(hKey)) { keys[hKey - FIRST_HANDLE][0] = '\0'; return ERROR_SUCCESS; }
     return predefined(hKey) ? ERROR_SUCCESS : ERROR_INVALID_HANDLE;
 }
 
@@ -94,8 +182,22 @@ uint32_t AssocQueryStringA(int32_t flags, int32_t str, const char *pszAssoc, con
     return S_OK;
 }
 
-/* No key is ever down or toggled. nVirtKey is 64-bit, as the import declares it. */
+/* Whether Shift (the one key the code asks for) is held on the X display the program runs on:
+ * down is a SHORT with its high-order bit set, as Windows gives it; up, or no display, is 0.
+ * nVirtKey is 64-bit, as the import declares it. */
 int32_t GetKeyState(int64_t nVirtKey)
 {
-    return 0;
+    static const KeySym shift[] = {XK_Shift_L, XK_Shift_R};
+    char map[32];
+    int down = 0;
+    Display *display;
+
+    if (nVirtKey != VK_SHIFT || (display = XOpenDisplay(NULL)) == NULL) return 0;
+    XQueryKeymap(display, map);
+    for (size_t i = 0; i < sizeof shift / sizeof shift[0]; i++) {
+        KeyCode code = XKeysymToKeycode(display, shift[i]);
+        if (code != 0 && (map[code / 8] >> (code % 8)) & 1) down = 1;
+    }
+    XCloseDisplay(display);
+    return down ? (int16_t)0xFF80 : 0;
 }
