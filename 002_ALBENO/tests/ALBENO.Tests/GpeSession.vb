@@ -18,6 +18,8 @@ Friend Class GpeSession
     Public Sub New()
         If madeCursor Then File.Copy(Path.Combine(AlbenoRun.Folder, "palette.cur"), cursor)
         If File.Exists("/usr/bin/jwm") Then wm = Process.Start(New ProcessStartInfo("/usr/bin/jwm") With {.UseShellExecute = False, .RedirectStandardError = True})
+        ' A window shown before the window manager is ready may never be activated.
+        Threading.Thread.Sleep(300)
         accept.Start()
         Form.Show()
         Dim until As Date = Now.AddSeconds(30)
@@ -27,7 +29,11 @@ Friend Class GpeSession
             Threading.Thread.Sleep(50)
         Loop
         accept.Stop()
-        If Form.Tag Is Nothing Then Throw New TimeoutException("the main window was never activated")
+        If Form.Tag Is Nothing Then
+            ' The window manager would otherwise outlive the test run, holding its output open.
+            Dispose()
+            Throw New TimeoutException("the main window was never activated")
+        End If
     End Sub
 
     Private Sub accept_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles accept.Tick
