@@ -1015,19 +1015,19 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
     ''' MouseDown: a dawn sample's index, or 12 plus a dusk sample's; "" off every cross.
     ''' </summary>
     Private Sub pctLCplot_MouseMove(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles pctLCplot.MouseMove
-        Dim i As Short
+        Dim i, hit As Short
         With LatCal.entries(tabLatCal.SelectedItem.Index - 1)
             If .Index <> -1 Then
                 For i = 0 To LocHeader.nLL - 1
-                    ' A cross is hit within 3 pixels each way.
-                    If .Dawn.Enabled And System.Math.Abs(eventArgs.X - gLCPlot.ScaleX(.Dawn.zenith(i))) < 3 And System.Math.Abs(eventArgs.Y - gLCPlot.ScaleY(System.Math.Abs(.Dawn.LL(i)) + .Dawn.CloudCover + .CommonCloudCover)) < 3 Then
-                        pctLCplot.Cursor = frmGPE.CustomCursor
-                        pctLCplot.Tag = CStr(i)
-                        Exit Sub
+                    hit = -1
+                    If OnCross(.Dawn, i, .CommonCloudCover, eventArgs) Then
+                        hit = i
+                    ElseIf OnCross(.Dusk, i, .CommonCloudCover, eventArgs) Then
+                        hit = i + 12
                     End If
-                    If .Dusk.Enabled And System.Math.Abs(eventArgs.X - gLCPlot.ScaleX(.Dusk.zenith(i))) < 3 And System.Math.Abs(eventArgs.Y - gLCPlot.ScaleY(System.Math.Abs(.Dusk.LL(i)) + .Dusk.CloudCover + .CommonCloudCover)) < 3 Then
+                    If hit <> -1 Then
                         pctLCplot.Cursor = frmGPE.CustomCursor
-                        pctLCplot.Tag = CStr(i + 12)
+                        pctLCplot.Tag = CStr(hit)
                         Exit Sub
                     End If
                 Next i
@@ -1036,6 +1036,12 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
         pctLCplot.Cursor = Cursors.Cross
         pctLCplot.Tag = ""
     End Sub
+
+    ''' <summary>Whether the mouse is within 3 pixels each way of sample i's cross of half, where ShowCurve draws it.</summary>
+    Private Function OnCross(ByVal half As LatCalEntry, ByVal i As Short, ByVal CommonCloudCover As Short, ByVal e As System.Windows.Forms.MouseEventArgs) As Boolean
+        Return half.Enabled AndAlso System.Math.Abs(e.X - gLCPlot.ScaleX(half.zenith(i))) < 3 AndAlso
+            System.Math.Abs(e.Y - gLCPlot.ScaleY(System.Math.Abs(half.LL(i)) + half.CloudCover + CommonCloudCover)) < 3
+    End Function
 
     Private Sub tabLatCal_ClickEvent(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tabLatCal.ClickEvent
         If tabLatCal.Tag <> "" Then Exit Sub

@@ -114,8 +114,9 @@ int32_t RegOpenKeyExA(uint32_t hKey, const char *subKey, int32_t options, int32_
     if (!predefined(hKey)) return ERROR_INVALID_HANDLE;
     for (size_t r = 0; r < sizeof roots / sizeof roots[0]; r++)
         if (roots[r].hKey == hKey) root = roots[r].name;
-    snprintf(key, sizeof key, "%s\\%s", root ? root : "", subKey ? subKey : "");
-    if (root == NULL || phkResult == NULL || !lookup(key, NULL, NULL, 0)) return ERROR_FILE_NOT_FOUND;
+    if (root == NULL || phkResult == NULL) return ERROR_FILE_NOT_FOUND;
+    snprintf(key, sizeof key, "%s\\%s", root, subKey ? subKey : "");
+    if (!lookup(key, NULL, NULL, 0)) return ERROR_FILE_NOT_FOUND;
     for (uint32_t i = 0; i < MAX_KEYS; i++)
         if (!keys[i][0]) {
             strcpy(keys[i], key);
