@@ -6,8 +6,10 @@ Public Class frmFilter
         If LocHeader.Filter.MaxDeltaCC < 10000 Then udDeltaCC.Value = LocHeader.Filter.MaxDeltaCC Else chkDeltaCC.Checked = False : udDeltaCC.Enabled = False
         If LocHeader.Filter.MaxLatMSD < 10000 Then
             ' Maximum must be raised before Value is set, because setting Value above Maximum
-            ' throws. For example, a stored 30 sets Maximum to 60.
+            ' throws. For example, a stored 30 sets Maximum to 60. Likewise a limit below 1 lowers
+            ' Minimum.
             If LocHeader.Filter.MaxLatMSD > udLatMSD.Maximum Then udLatMSD.Maximum = LocHeader.Filter.MaxLatMSD * 2
+            If LocHeader.Filter.MaxLatMSD < udLatMSD.Minimum Then udLatMSD.Minimum = LocHeader.Filter.MaxLatMSD
             udLatMSD.Value = LocHeader.Filter.MaxLatMSD
         Else
             chkLatMSD.Checked = False : udLatMSD.Enabled = False
@@ -59,9 +61,9 @@ Public Class frmFilter
 
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         ' Writing 10000 turns the check off, matching the test on load. Decimal values round to
-        ' whole numbers, so 4.5 becomes 4.
+        ' whole numbers, so 4.5 becomes 4, except the latitude MSD limit, which keeps its tenths.
         If chkDeltaCC.Checked Then LocHeader.Filter.MaxDeltaCC = Convert.ToInt16(udDeltaCC.Value) Else LocHeader.Filter.MaxDeltaCC = 10000
-        If chkLatMSD.Checked Then LocHeader.Filter.MaxLatMSD = Convert.ToInt16(udLatMSD.Value) Else LocHeader.Filter.MaxLatMSD = 10000
+        If chkLatMSD.Checked Then LocHeader.Filter.MaxLatMSD = Convert.ToSingle(udLatMSD.Value) Else LocHeader.Filter.MaxLatMSD = 10000
         If chkLatU.Checked Then LocHeader.Filter.MaxLatU = Convert.ToInt16(udLatU.Value) Else LocHeader.Filter.MaxLatU = 10000
         frmGPE.LocationFilter(True)
         Me.Close()

@@ -32,7 +32,7 @@ Partial Friend Class frmGPE
 		Next 
 		ReDim TrackData(LocCount - 1)
 		' Any runtime error, or a cancelled dialog, jumps to WorkAround, which closes file 2 and
-		' leaves without writing or opening a script.
+		' leaves without writing or opening a script; an error is reported.
 		On Error GoTo WorkAround
 		With CDSave
 			.Filter = "LL txt files (*-LL.txt)|*-LL.txt"
@@ -236,7 +236,7 @@ Partial Friend Class frmGPE
 		If index = 1 Then 'ask for the SST from the Web server
 			Print(2, "path<-get.sst.from.server(track,")
 			' Negative longitudes are moved into the 0–360 range, so -30 becomes 330.
-			If frmLocation.LowLong > 0 Then Print(2, CStr(frmLocation.LowLong) & ",") Else Print(2, CStr(360 + frmLocation.LowLong) & ",")
+			If frmLocation.LowLong >= 0 Then Print(2, CStr(frmLocation.LowLong) & ",") Else Print(2, CStr(360 + frmLocation.LowLong) & ",")
 			If frmLocation.HighLong > 0 Then Print(2, CStr(frmLocation.HighLong) & ",") Else Print(2, CStr(360 + frmLocation.HighLong) & ",")
 			PrintLine(2, CStr(frmLocation.LowLat) & "," & CStr(frmLocation.HighLat) & ")")
 			
@@ -325,5 +325,6 @@ Partial Friend Class frmGPE
 		Exit Sub
 WorkAround: 
 		FileClose(2)
+		If Err.Number <> 0 Then MsgBox("The Trackit files could not be written:" & vbNewLine & Err.Description, MsgBoxStyle.Critical, "Trackit")
 	End Sub
 End Class

@@ -106,7 +106,7 @@ Partial Friend Class frmGPE
         Version3Header(11) = 101
         versionheaderlength = Version3Header.Length - 1  'Is the file in pre-V4LocFormat?
         V3Format = False
-        ReDim fbytes(fsDat.Length) 'UPGRADE_WARNING: Couldn't resolve default property of object fbytes(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
+        ReDim fbytes(fsDat.Length - 1) 'UPGRADE_WARNING: Couldn't resolve default property of object fbytes(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         fsDat.Read(fbytes, 0, fsDat.Length)
 
         For j = 0 To fbytes.Length - versionheaderlength - 1
@@ -124,7 +124,11 @@ Partial Friend Class frmGPE
             fsDat.Close()
             Try
                 My.Computer.FileSystem.RenameFile(InputFile, New System.IO.FileInfo(OutputFileBaseName & ".oldFormat.wcg2").Name)
-            Catch
+            Catch ex As Exception
+                MsgBox("Your input file is in an old format.  It was not converted, because it could not be saved as:" & vbNewLine & OutputFileBaseName & ".oldFormat.wcg2" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "File Conversion")
+                InputFileTitle = ""
+                flxMessage.Visible = False
+                Exit Sub
             End Try
             MsgBox("Your input file was in an old format.  It has been automatically converted to the current format.  Your original file has been saved as:" & vbNewLine & OutputFileBaseName & ".oldFormat.wcg2", MsgBoxStyle.OkOnly, "File Conversion")
             fsDat = New IO.FileStream(InputFile, IO.FileMode.Create)
@@ -161,94 +165,98 @@ Partial Friend Class frmGPE
 
         ' The BinaryFormatter object does the serialization.
         fbf = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter 'Set up the binary formatter
-        ' Deserialize LocHeaders from the file.
-        'UPGRADE_WARNING: Couldn't resolve default property of object fbf.Deserialize(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        LocHeader = fbf.Deserialize(fsDat)
+        fbf.Binder = New Wcg2Binder
+        Try
+            ' Deserialize LocHeaders from the file.
+            'UPGRADE_WARNING: Couldn't resolve default property of object fbf.Deserialize(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
+            LocHeader = fbf.Deserialize(fsDat)
 
-        'Check that the program is not out-of-date with this version of .wcg2 file
-        If LocHeader.Major(0) > My.Application.Info.Version.Major Then
-            MsgBox("This .wcg file was generated with future version (" & LocHeader.Major(0) & "." & Format(LocHeader.Minor, "00") & ") of WC-GPE." & vbCrLf & "Data from this decoder are not supported by this program." & vbCrLf & "You need to install a more recent version of WC-GPE", MsgBoxStyle.Critical, "Fatal Error")
-            fsDat.Close()
-            InputFileTitle = ""
-            flxMessage.Visible = False
-            Exit Sub
-        End If
-        If LocHeader.Major(0) < My.Application.Info.Version.Major Then
-            MsgBox("This .wcg file was generated with earlier version (" & LocHeader.Major(0) & "." & Format(LocHeader.Minor, "00") & ") of WC-GPE." & vbCrLf & "Data from this decoder are not supported by this program." & vbCrLf & "You must re-extract the data from the Argos or .wch files using the WC-DAP program", MsgBoxStyle.Critical, "Fatal Error")
-            fsDat.Close()
-            InputFileTitle = ""
-            flxMessage.Visible = False
-            Exit Sub
-        End If
-
-        ReDim LocMessage(2 * LocHeader.Nloc)
-
-        mnuDeleteExtArgos.Visible = LocHeader.ExtArgosEnabled
-        mnuDeleteKalman.Visible = LocHeader.KFTrackEnabled
-        mnuDeleteUKFSST.Visible = LocHeader.UKFSSTEnabled
-        mnuDeleteTrackit.Visible = LocHeader.TrackitEnabled
-        mnuDeleteTrackitSST.Visible = LocHeader.TrackitSSTEnabled
-        mnuRemoveCalLat.Enabled = LocHeader.LatCalibrated
-        mnuManualCalibration.Enabled = LocHeader.LatCalibrated
-        mnuLatLong1.Enabled = (LocHeader.LongAllProcessed) And (LocHeader.LatCalibrated Or CanBeAutoCalibrated(LocHeader.Instrument))
-        mnuLatLongAll.Enabled = mnuLatLong1.Enabled
-        mnuDefaultCalLat.Enabled = CanBeAutoCalibrated(LocHeader.Instrument)
-        mnuLong360.Checked = LocHeader.Use360long
-        LatIsCalibrated = LocHeader.LatCalibrated
-        If LocHeader.Filter.MaxDeltaCC = 0 Then 'Set defaults filter values
-            LocHeader.Filter.MaxDeltaCC = 50
-            LocHeader.Filter.MaxLatMSD = 5
-            LocHeader.Filter.MaxLatU = 20
-            Dirty = True
-        End If
-
-        pnlGraph.Visible = True
-        txtComments.Visible = True
-        txtSysComments.Visible = True
-
-        If LocHeader.nLL = 0 Then
-            LocHeader.nLL = 9
-            If LocHeader.Source <= InputType.NOSE Then
-                LocHeader.nLL = 12
+            'Check that the program is not out-of-date with this version of .wcg2 file
+            If LocHeader.Major(0) > My.Application.Info.Version.Major Then
+                MsgBox("This .wcg file was generated with future version (" & LocHeader.Major(0) & "." & Format(LocHeader.Minor, "00") & ") of WC-GPE." & vbCrLf & "Data from this decoder are not supported by this program." & vbCrLf & "You need to install a more recent version of WC-GPE", MsgBoxStyle.Critical, "Fatal Error")
+                fsDat.Close()
+                InputFileTitle = ""
+                flxMessage.Visible = False
+                Exit Sub
             End If
-        End If
+            If LocHeader.Major(0) < My.Application.Info.Version.Major Then
+                MsgBox("This .wcg file was generated with earlier version (" & LocHeader.Major(0) & "." & Format(LocHeader.Minor, "00") & ") of WC-GPE." & vbCrLf & "Data from this decoder are not supported by this program." & vbCrLf & "You must re-extract the data from the Argos or .wch files using the WC-DAP program", MsgBoxStyle.Critical, "Fatal Error")
+                fsDat.Close()
+                InputFileTitle = ""
+                flxMessage.Visible = False
+                Exit Sub
+            End If
 
-        If V3Format Then
-            V3Loc = New VxLocFormat
-            For i = 0 To LocHeader.Nloc - 1
-                V3Loc = fbf.Deserialize(fsDat)
-                LocMessage(i) = New V4LocFormat(V3Loc) 'Move the V3Loc values to the newer structure V4LocFormat
-            Next i
-        Else
-            For i = 0 To LocHeader.Nloc - 1
-                LocMessage(i) = fbf.Deserialize(fsDat)
-            Next i
-        End If
+            ReDim LocMessage(2 * LocHeader.Nloc)
 
-        LatCal = fbf.Deserialize(fsDat)
+            mnuDeleteExtArgos.Visible = LocHeader.ExtArgosEnabled
+            mnuDeleteKalman.Visible = LocHeader.KFTrackEnabled
+            mnuDeleteUKFSST.Visible = LocHeader.UKFSSTEnabled
+            mnuDeleteTrackit.Visible = LocHeader.TrackitEnabled
+            mnuDeleteTrackitSST.Visible = LocHeader.TrackitSSTEnabled
+            mnuRemoveCalLat.Enabled = LocHeader.LatCalibrated
+            mnuManualCalibration.Enabled = LocHeader.LatCalibrated
+            mnuLatLong1.Enabled = (LocHeader.LongAllProcessed) And (LocHeader.LatCalibrated Or CanBeAutoCalibrated(LocHeader.Instrument))
+            mnuLatLongAll.Enabled = mnuLatLong1.Enabled
+            mnuDefaultCalLat.Enabled = CanBeAutoCalibrated(LocHeader.Instrument)
+            mnuLong360.Checked = LocHeader.Use360long
+            LatIsCalibrated = LocHeader.LatCalibrated
+            If LocHeader.Filter.MaxDeltaCC = 0 Then 'Set defaults filter values
+                LocHeader.Filter.MaxDeltaCC = 50
+                LocHeader.Filter.MaxLatMSD = 5
+                LocHeader.Filter.MaxLatU = 20
+                Dirty = True
+            End If
 
-        If LocHeader.ExtArgosEnabled Then
-            LocalLocations = fbf.Deserialize(fsDat)
-        End If
-        If LocHeader.KFTrackEnabled Then
-            Try
-                LastKFTrackParam = fbf.Deserialize(fsDat)
-            Catch
+            pnlGraph.Visible = True
+            txtComments.Visible = True
+            txtSysComments.Visible = True
+
+            If LocHeader.nLL = 0 Then
+                LocHeader.nLL = 9
+                If LocHeader.Source <= InputType.NOSE Then
+                    LocHeader.nLL = 12
+                End If
+            End If
+
+            If V3Format Then
+                V3Loc = New VxLocFormat
+                For i = 0 To LocHeader.Nloc - 1
+                    V3Loc = fbf.Deserialize(fsDat)
+                    LocMessage(i) = New V4LocFormat(V3Loc) 'Move the V3Loc values to the newer structure V4LocFormat
+                Next i
+            Else
+                For i = 0 To LocHeader.Nloc - 1
+                    LocMessage(i) = fbf.Deserialize(fsDat)
+                Next i
+            End If
+
+            LatCal = fbf.Deserialize(fsDat)
+
+            If LocHeader.ExtArgosEnabled Then
+                LocalLocations = fbf.Deserialize(fsDat)
+            End If
+            If LocHeader.KFTrackEnabled Then
+                Try
+                    LastKFTrackParam = fbf.Deserialize(fsDat)
+                Catch
+                    LastKFTrackParam = New KFTrackParam
+                End Try
+            Else
                 LastKFTrackParam = New KFTrackParam
-            End Try
-        Else
-            LastKFTrackParam = New KFTrackParam
-        End If
-        If LocHeader.UKFSSTEnabled Then
-            Try
-                LastUKFSSTParam = fbf.Deserialize(fsDat)
-            Catch
+            End If
+            If LocHeader.UKFSSTEnabled Then
+                Try
+                    LastUKFSSTParam = fbf.Deserialize(fsDat)
+                Catch
+                    LastUKFSSTParam = New UKFSSTParams()
+                End Try
+            Else
                 LastUKFSSTParam = New UKFSSTParams()
-            End Try
-        Else
-            LastUKFSSTParam = New UKFSSTParams()
-        End If
-        fsDat.Close()
+            End If
+        Finally
+            fsDat.Close()
+        End Try
         If V3Format Then mnuFileSave_Click(Nothing, Nothing)
         My.Computer.FileSystem.CopyFile(InputFile, BackupFile, True)
 
@@ -464,6 +472,7 @@ ExitFromLoad:
         frmLocation.cmdAbort.Visible = False
         Dirty = True
         LocHeader.LatAllProcessed = Not AbortAutoRun
+        If MBoxflag And Not Quiet Then MsgBox(MBoxMessage, MsgBoxStyle.Information)
     End Sub
 
     Public Sub mnuLicense_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuLicense.Click

@@ -407,28 +407,31 @@ Exit_Load:
 
         formatter = New BinaryFormatter
 
-        ' The stream holds no markers, so its layout is fixed by this order and by the conditions
-        ' below. A reader must follow the same order and conditions: header, Nloc messages,
-        ' LatCal, then the optional items.
-        formatter.Serialize(fs, LocHeader)
+        Try
+            ' The stream holds no markers, so its layout is fixed by this order and by the conditions
+            ' below. A reader must follow the same order and conditions: header, Nloc messages,
+            ' LatCal, then the optional items.
+            formatter.Serialize(fs, LocHeader)
 
-        For n = 0 To LocHeader.Nloc - 1
-            formatter.Serialize(fs, LocMessage(n))
-        Next    ' n = 0 To LocHeader.Nloc - 1
+            For n = 0 To LocHeader.Nloc - 1
+                formatter.Serialize(fs, LocMessage(n))
+            Next    ' n = 0 To LocHeader.Nloc - 1
 
-        ' Save values for LatCal, LocalLocations
-        formatter.Serialize(fs, LatCal)
-        If LocHeader.ExtArgosEnabled AndAlso LocalLocations IsNot Nothing Then
-            formatter.Serialize(fs, LocalLocations)
-        End If
-        If LocHeader.KFTrackEnabled Then
-            formatter.Serialize(fs, LastKFTrackParam)
-        End If
-        If LocHeader.UKFSSTEnabled Then
-            formatter.Serialize(fs, LastUKFSSTParam)
-        End If
+            ' Save values for LatCal, LocalLocations
+            formatter.Serialize(fs, LatCal)
+            If LocHeader.ExtArgosEnabled AndAlso LocalLocations IsNot Nothing Then
+                formatter.Serialize(fs, LocalLocations)
+            End If
+            If LocHeader.KFTrackEnabled Then
+                formatter.Serialize(fs, LastKFTrackParam)
+            End If
+            If LocHeader.UKFSSTEnabled Then
+                formatter.Serialize(fs, LastUKFSSTParam)
+            End If
 
-        fs.Close()
+        Finally
+            fs.Close()
+        End Try
 
         Dirty = False
         formatter = Nothing
@@ -476,8 +479,9 @@ Exit_Load:
 
         mnuFileSave.Enabled = True
 
-' Any error jumps here and ends the routine without a message.
+' Any error jumps here and ends the routine with a message.
 Err_Open:
+        If Err.Number <> 0 Then MsgBox("The file could not be saved:" & vbNewLine & Err.Description, MsgBoxStyle.Critical, "Save As")
 
     End Sub    ' frmGPE.mnuFileSaveAs_Click
 

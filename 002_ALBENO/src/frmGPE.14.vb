@@ -73,6 +73,12 @@ Partial Friend Class frmGPE
                     Next
                 End If
             Next
+            ' Without such a reading there is nothing to scale to, and the data stay as they are.
+            If LocHeader.TargetLL = 0 Then
+                LocHeader.AutoMinMaxLL = True
+                MsgBox("No record after the end date has both dusk and dawn readings, so the data were not rescaled.")
+                Exit Sub
+            End If
             With flxMessage
                 For il = 0 To LocHeader.Nloc - 1
                     ' The four calibration records keep their readings and scale.
@@ -344,7 +350,7 @@ Partial Friend Class frmGPE
         LocMessage(CLoc).LatNorth = 80
         For il = CShort(hlat * 2) To 160
             If LatMSD(il + 160).Best > MSD * 2 Or LatNs(il + 160).Best <= 0 Then
-                If LatMSD(il + 160).Best = 9999 And il > 0 Then il = il - 1
+                If LatMSD(il + 160).Best = 9999 And il > -160 Then il = il - 1
                 LocMessage(CLoc).LatNorth = il / 2
                 gMSDPlot.Line(il / 2, LatMSD(il + 160).Best, System.Drawing.Pens.Black)
                 Exit For

@@ -313,19 +313,17 @@ exit_sokay:
     End Sub
 
     ''' <summary>
-    ''' Unlike the other delete handlers, chkTrackitSST is cleared and disabled only when tab 3 is
-    ''' showing. On other tabs the plot is redrawn instead.
+    ''' Like the other delete handlers, chkTrackitSST is cleared and disabled, and the plot is
+    ''' redrawn unless tab 3 is showing.
     ''' </summary>
     Private Sub mnuDeleteTrackitSST_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDeleteTrackitSST.Click
         LocHeader.TrackitSSTEnabled = False
         Dirty = True
         mnuDeleteTrackitSST.Visible = False
+        frmLocation.chkTrackitSST.Enabled = False
+        frmLocation.chkTrackitSST.Checked = False
         If frmLocation.tabGraph.SelectedIndex <> 3 Then
             Redraw()
-        Else
-            frmLocation.chkTrackitSST.Enabled = False
-            frmLocation.chkTrackitSST.Checked = False
-
         End If
 
     End Sub
@@ -336,7 +334,7 @@ exit_sokay:
     End Sub
 
     Private Sub mnuFileSaveCopyAs_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileSaveCopyAs.Click
-        ' Any error ends the save silently.
+        ' Any error ends the save with a message.
         On Error GoTo Exit_SaveCopyAs
         Dim I As Short
 
@@ -370,13 +368,15 @@ exit_sokay:
             fs = Nothing
         End With
 Exit_SaveCopyAs:
+        If fs IsNot Nothing Then fs.Close()
+        If Err.Number <> 0 Then MsgBox("The copy could not be saved:" & vbNewLine & Err.Description, MsgBoxStyle.Critical, "Save Copy As")
     End Sub
 
     Private Sub mnuFileAbort_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileAbort.Click
 
         Try
             ' The session backup is renamed back over the input file, restoring it as it was
-            ' before the session. Any error in these steps is swallowed and the form still closes.
+            ' before the session. An error in these steps is reported and the form stays open.
             If InputType = Inputs.WCG2 Then
                 My.Computer.FileSystem.DeleteFile(InputFile)
                 My.Computer.FileSystem.RenameFile(BackupFile, New FileInfo(InputFile).Name)
@@ -391,6 +391,8 @@ Exit_SaveCopyAs:
                 End If
             End If
         Catch ex As Exception
+            MsgBox("The analysis could not be abandoned:" & vbNewLine & ex.Message & vbNewLine & "The input file as it was before the session is " & BackupFile, MsgBoxStyle.Critical, "Abort")
+            Exit Sub
         End Try
         ' This is cleared before Close so the abandoned analysis counts as unchanged when the form
         ' closes.
@@ -406,11 +408,12 @@ Exit_SaveCopyAs:
                 My.Computer.FileSystem.RenameFile(BackupFile, New FileInfo(InputFile).Name)
             End If
             ' Clearing the title and Dirty before FileDrop makes the reload start fresh. If any
-            ' step fails, the reload does not happen.
+            ' step fails, the reload does not happen and the error is reported.
             InputFileTitle = ""
             Dirty = False
             FileDrop(InputFile)
         Catch ex As Exception
+            MsgBox("The analysis could not be restarted:" & vbNewLine & ex.Message & vbNewLine & "The input file as it was before the session is " & BackupFile, MsgBoxStyle.Critical, "Restart")
         End Try
     End Sub
 

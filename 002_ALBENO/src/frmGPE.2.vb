@@ -38,6 +38,7 @@ Partial Friend Class frmGPE
             For I = 0 To LocHeader.nLL - 1
                 If .Dusk.LL(I) > 0 Then
                     Z(N) = Abs(.Dusk.LL(I))
+                    yd(N) = Z(N)
                     D = .Dusk.TimeDate(I)
                     xd(N) = solarzenith(.Argos.Latitude, .Argos.Longitude, D, False)
                     If xd(N) >= LocHeader.minZ Then
@@ -96,8 +97,9 @@ Partial Friend Class frmGPE
                     End If
                 Loop While .Dusk.CloudCover <= 30
                 ' The counter sits one past the last improving offset. For example, gains at 0, 1
-                ' and 2 and a worse fit at 3 leave 3, which steps back to 2.
-                .Dusk.CloudCover -= 1S
+                ' and 2 and a worse fit at 3 leave 3, which steps back to 2. A failed fit at 0
+                ' leaves 0.
+                If .Dusk.CloudCover > 0 Then .Dusk.CloudCover -= 1S
                 ' Dawn offsets are tried only when no dusk offset beat zero. Dusk values are reset
                 ' to their unshifted levels first.
                 If .Dusk.CloudCover = 0 Then
@@ -127,6 +129,7 @@ Partial Friend Class frmGPE
                             Case 2
                                 A(0) = 94 : A(1) = 0.3 : A(2) = Y - LocHeader.MinLL 'good faith estimates
                         End Select
+                        Err.Clear()
                         LeastSqX1.FitData(N, NCC, xd, yd, sig, AddressOf LLZenithFunction, A, B, CC, UB)
                         If Err.Number = 0 Then
                             If CC < CalcBestCC Then

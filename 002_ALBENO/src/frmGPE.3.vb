@@ -123,7 +123,6 @@ Partial Friend Class frmGPE
 			LatLon(i).Best = LatLon(i).Current
 			besteverror.Best = besteverror.Current
 			besterror.Best = besterror.Current
-			besterror.Current = 9999
 NextI:
 		Next dLat
 		Err.Clear()
@@ -282,7 +281,7 @@ NextI:
 				Next
 				If LocMessage(iLoc).Dusk.LLcount < 5 Then
 					LocMessage(iLoc).Rejected = True
-					LocMessage(iLoc).SysComments = "Rejected: Too few LL readings in Dusk (" & LocMessage(iLoc).Dusk.LLcount & ")" & vbCrLf
+					LocMessage(iLoc).SysComments = LocMessage(iLoc).SysComments.Trim & "Rejected: Too few LL readings in Dusk (" & LocMessage(iLoc).Dusk.LLcount & ")" & vbCrLf
 				End If
 				If Math.Abs(mxLL - MinLL) < 20 Then
 					LocMessage(iLoc).Rejected = True

@@ -85,6 +85,10 @@ Partial Friend Class frmGPE
                 Select Case LocHeader.Hemisphere
                     Case 0
                         optHemisphereN.Checked = True
+                    Case 1
+                        optHemisphereS.Checked = True
+                    Case 2
+                        optHemisphereB.Checked = True
                 End Select
             Else
                 fraHemisphere.Visible = False

@@ -44,9 +44,10 @@ Partial Friend Class frmGPE
         Array.Sort(LatMSD)
         ' gn * 0.9 is rounded to an integer index with banker's rounding, e.g. gn = 20 gives index
         ' 18 and gn = 15 gives 13.5, which rounds to 14; with fewer than 5 values it is the last one.
-        LocHeader.Filter.MaxLatMSD = LatMSD(Math.Min(CInt(gn * 0.9), gn - 1))
+        ' With no value at all the limits stay as they are.
+        If gn > 0 Then LocHeader.Filter.MaxLatMSD = LatMSD(Math.Min(CInt(gn * 0.9), gn - 1))
         Array.Sort(LatU)
-        LocHeader.Filter.MaxLatU = LatU(Math.Min(CInt(gn * 0.9), gn - 1))
+        If gn > 0 Then LocHeader.Filter.MaxLatU = LatU(Math.Min(CInt(gn * 0.9), gn - 1))
         Erase LatMSD
         Erase LatU
 
@@ -79,8 +80,8 @@ ApplyLimits:
                     LocMessage(I).UserRejected = True
                 End If
                 ' A message that fails none of the three tests is un-rejected, which undoes an
-                ' earlier filter run.
-                If LocMessage(I).Comments = "" Then LocMessage(I).UserRejected = False
+                ' earlier filter run; a message the user rejected by hand stays rejected.
+                If LocMessage(I).Comments = "" And LocMessage(I).SysComments.Trim <> "Message manually rejected" Then LocMessage(I).UserRejected = False
             End If
         Next I
         AcceptReject()
@@ -348,7 +349,7 @@ ApplyLimits:
         If Not Quiet Then
             ' Operand, read from the Shift key state at activation, shows the save and export
             ' menus even when invoked by DAP.
-            Operand = (GetKeyState(System.Windows.Forms.Keys.ShiftKey) And &H1000) <> 0
+            Operand = (GetKeyState(System.Windows.Forms.Keys.ShiftKey) And &H8000) <> 0
             mnuLoadDAP.Visible = Not InvokedByDAP
             mnuLoadDAPretriever.Visible = Not InvokedByDAP And RetrieverProject <> ""
             mnuFileLoad.Visible = Not InvokedByDAP

@@ -14,6 +14,7 @@ Partial Friend Class frmGPE
 
 
     Private Sub frmGPE_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Dim saving As Boolean = True
 
         Try
 
@@ -24,6 +25,7 @@ Partial Friend Class frmGPE
                 e.Cancel = True
                 Exit Sub
             End If
+            saving = False
             frmLocation.LocalDroppedFile = ""
 
             If My.Application.OpenForms.Count > 1 Then
@@ -34,7 +36,14 @@ Partial Friend Class frmGPE
                 Next f
             End If
 
-        Catch
+        Catch ex As Exception
+            ' A save that fails is reported (not in batch mode) and keeps the window, its data and
+            ' the backup; when invoked by DAP, which saves without asking, the close goes on.
+            If saving Then
+                If Not Quiet Then MsgBox("The processed data could not be saved:" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "Application Close")
+                e.Cancel = Not InvokedByDAP
+                If e.Cancel Then Exit Sub
+            End If
         End Try
 
         ' Settings are saved even when closing the other forms fails, because that error is
@@ -167,21 +176,24 @@ Partial Friend Class frmGPE
 
         Me.Cursor = Cursors.WaitCursor
 
-        ' create a http request to the url
-        request = CType(WebRequest.Create(url), HttpWebRequest)
-
         Try
+            ' create a http request to the url
+            request = CType(WebRequest.Create(url), HttpWebRequest)
+
             ' getting the response from the request to the url
             response = CType(request.GetResponse(), HttpWebResponse)
             ' This line gets the final URL after any and all redirections
             reqUrl = response.ResponseUri.AbsoluteUri.ToString
+            response.Close()
         Catch ex As WebException
             ' GetResponse raises WebException for failed connections and for error status codes,
             ' so both return an empty string. Other exceptions still reach the caller.
             reqUrl = ""
+            If ex.Response IsNot Nothing Then ex.Response.Close()
+        Finally
+            Me.Cursor = Cursors.Default
         End Try
 
-        Me.Cursor = Cursors.Default
         'returning the final URL in use
         Return reqUrl
     End Function

@@ -1108,6 +1108,10 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
                 Select Case .LocType
                     Case 0
                         optLocationDeploy.Checked = True
+                    Case 1
+                        optLocationPopup.Checked = True
+                    Case 2
+                        optLocationArgos.Checked = True
                 End Select
                 'The location has been setup in the combo box
                 txtDeployLat.Tag = "S"

@@ -12,15 +12,15 @@ Partial Module modPublic
    Public Const KEY_PRESSED As Integer = &H1000
    Public Declare Sub SetWindowPos Lib "user32" (ByVal hWnd As Integer, ByVal hWndInsertAfter As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal cx As Integer, ByVal CY As Integer, ByVal wFlags As Integer)
    Public Declare Function RegOpenKeyEx Lib "advapi32.dll" Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
-   Public Declare Function RegQueryValueEx Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Integer, ByRef lpcbData As Integer) As Integer
+   Public Declare Function RegQueryValueEx Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As IntPtr, ByRef lpcbData As Integer) As Integer
    ''' <summary>
-   ''' This declares the same entry point with a String buffer so text data can be read. The Integer
-   ''' form is used to probe the type and size.
+   ''' This declares the same entry point with a String buffer so text data can be read. The IntPtr
+   ''' form, given no buffer, is used to probe the type and size.
    ''' </summary>
    Private Declare Function RegQueryValueExStr Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As String, ByRef lpcbData As Integer) As Integer
    Public Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
    Private Declare Function AssocQueryString Lib "shlwapi.dll" Alias "AssocQueryStringA" (ByVal flags As ASSOCF, ByVal str As ASSOCSTR, ByVal pszAssoc As String, ByVal pszExtra As String, ByVal pszOut As String, ByRef pcchOut As Long) As UInteger
-   Public Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Long) As Integer
+   Public Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Integer) As Integer
 
    Private Enum ASSOCF
       ASSOCF_INIT_NOREMAPCLSID = &H1
@@ -272,7 +272,7 @@ BadGetTitle:
          Exit Function
       End If
       ce = 1
-      ct = 1
+      ct = 0
       cf = 1
       For i = 1 To Len(s)
          If Mid(s, i, 1) = "," Then
@@ -370,7 +370,7 @@ recalcDelay:
       RegQueryStringValue = ""
       ' The first call passes no buffer, to learn the type and size in bytes. The string call then
       ' fills a buffer of that size.
-      lResult = RegQueryValueEx(hKey, strValueName, 0, lValueType, 0, lDataBufSize)
+      lResult = RegQueryValueEx(hKey, strValueName, 0, lValueType, IntPtr.Zero, lDataBufSize)
       If lResult = 0 Then
          If lValueType = REG_SZ Then
             strBuf = New String(Chr(0), lDataBufSize)
@@ -394,10 +394,10 @@ recalcDelay:
 
       ' Reads degrees, minutes and seconds in turn, consuming the caller's string. For example,
       ' "-45 30 36" gives -45 - 0.5 - 0.01 = -45.51. Minutes and seconds take the sign of the
-      ' degrees, so with 0 degrees they are dropped, because Math.Sign(0) is 0.
+      ' degrees; with 0 degrees they count as positive.
       GetAngle = cVal(s, True)
-      GetAngle = GetAngle + Math.Sign(GetAngle) * cVal(s, False) / 60
-      GetAngle = GetAngle + Math.Sign(GetAngle) * cVal(s, False) / 3600
+      GetAngle = GetAngle + If(GetAngle < 0, -1, 1) * cVal(s, False) / 60
+      GetAngle = GetAngle + If(GetAngle < 0, -1, 1) * cVal(s, False) / 3600
 
    End Function
 
@@ -776,11 +776,11 @@ FitDDFail:
                End If
             Next i
             ' Dawn and dusk slopes must have opposite signs. This check runs only when ShowGraph
-            ' is set.
+            ' is set; a record that fails it is rejected and the fit flagged as failed.
             If bestDawn.Time = Date.FromOADate(0) Or bestDusk.Time = Date.FromOADate(0) Or bestDusk.Slope * bestDawn.Slope > 0 Then
-               LocMessage(CLoc).Rejected = False
+               LocMessage(CLoc).Rejected = True
                LocMessage(CLoc).SysComments = "Bad longitude slope for dusk or dawn"
-               Exit Sub
+               GoTo Longfail
             End If
             'Draw fit to dusk data
             TestTime = LocMessage(CLoc).Dusk.TimeDate(0).AddHours(-1)
@@ -840,7 +840,7 @@ FitDDFail:
          If (sumLong2 / n - (sumLong / n) ^ 2) > 0 Then
             ' With n = 1 the variance term is zero, so the else branch avoids dividing by n - 1 =
             ' 0.
-            sd = Math.Sqrt(sumLong2 / n - (sumLong / n) ^ 2) * n / (n - 1)
+            sd = Math.Sqrt((sumLong2 / n - (sumLong / n) ^ 2) * n / (n - 1))
          Else
             sd = 0
          End If

@@ -68,13 +68,16 @@ Module modStructures
 			Dim br As New BinaryReader(fs)
 			' The file is read row by row, each row holding 2161 little-endian Int16 values. The
 			' first row is stored at latitude index 1080 (+90), so the file runs north to south.
-			For i = 0 To 1080
-                For j = 0 To 2160
-                    _map(j, 1080 - i) = br.ReadInt16
-                Next
-			Next
-			fs.Close()
-			br.Close()
+			Try
+				For i = 0 To 1080
+					For j = 0 To 2160
+						_map(j, 1080 - i) = br.ReadInt16
+					Next
+				Next
+			Finally
+				fs.Close()
+				br.Close()
+			End Try
 			fs = Nothing
 			br = Nothing
 		End Sub
@@ -183,9 +186,24 @@ Module modStructures
         Public Current As Short
     End Structure
     <Serializable()> Public Structure FilterParams
-        Public MaxLatMSD As Short
+        Implements System.Runtime.Serialization.ISerializable
+        Public MaxLatMSD As Single
         Public MaxLatU As Short
         Public MaxDeltaCC As Short
+        ''' <summary>
+        ''' Files written while the MSD limit was a whole number hold it as a Short; GetSingle reads
+        ''' either.
+        ''' </summary>
+        Private Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+            MaxLatMSD = info.GetSingle("MaxLatMSD")
+            MaxLatU = info.GetInt16("MaxLatU")
+            MaxDeltaCC = info.GetInt16("MaxDeltaCC")
+        End Sub
+        Public Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext) Implements System.Runtime.Serialization.ISerializable.GetObjectData
+            info.AddValue("MaxLatMSD", MaxLatMSD)
+            info.AddValue("MaxLatU", MaxLatU)
+            info.AddValue("MaxDeltaCC", MaxDeltaCC)
+        End Sub
     End Structure
     Public Class gFitFormat
         Public gT1 As Double = 0
@@ -545,5 +563,25 @@ Module modStructures
 			ms = Nothing
 			bf = Nothing
 		End Sub
+	End Class
+	''' <summary>
+	''' Lets a .wcg2 file name only the types the program writes into it: its own records, the
+	''' Kalman filter parameters and System.Drawing.Color. Any other type stops the read.
+	''' </summary>
+	Public Class Wcg2Binder
+		Inherits System.Runtime.Serialization.SerializationBinder
+		Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+			Dim t As Type = Nothing
+			Select Case New System.Reflection.AssemblyName(assemblyName).Name
+				Case GetType(Wcg2Binder).Assembly.GetName().Name
+					t = GetType(Wcg2Binder).Assembly.GetType(typeName)
+				Case GetType(SyneNia.UKFSSTDriver.KFilterParam).Assembly.GetName().Name
+					t = GetType(SyneNia.UKFSSTDriver.KFilterParam).Assembly.GetType(typeName)
+				Case GetType(System.Drawing.Color).Assembly.GetName().Name
+					If typeName = GetType(System.Drawing.Color).FullName Then t = GetType(System.Drawing.Color)
+			End Select
+			If t Is Nothing Then Throw New System.Runtime.Serialization.SerializationException("A .wcg2 file holds no " & typeName)
+			Return t
+		End Function
 	End Class
 End Module

@@ -127,7 +127,7 @@ int32_t RegOpenKeyExA(uint32_t hKey, const char *subKey, int32_t options, int32_
 }
 
 /* A string value of an opened key: its type and size in bytes with the null, and the text when
- * the buffer holds it. A buffer of size 0 is a size query, as the code's first call makes it. */
+ * the buffer holds it. No buffer is a size query; a buffer too small gives ERROR_MORE_DATA. */
 int32_t RegQueryValueExA(uint32_t hKey, const char *valueName, int32_t reserved, int32_t *type, void *data, int32_t *cbData)
 {
     char value[4096];
@@ -137,7 +137,7 @@ int32_t RegQueryValueExA(uint32_t hKey, const char *valueName, int32_t reserved,
     if (!lookup(keys[hKey - FIRST_HANDLE], valueName ? valueName : "", value, sizeof value)) return ERROR_FILE_NOT_FOUND;
     need = (int32_t)strlen(value) + 1;
     if (type != NULL) *type = REG_SZ;
-    if (data == NULL || cbData == NULL || *cbData == 0) {
+    if (data == NULL || cbData == NULL) {
         if (cbData != NULL) *cbData = need;
         return ERROR_SUCCESS;
     }
@@ -185,8 +185,8 @@ uint32_t AssocQueryStringA(int32_t flags, int32_t str, const char *pszAssoc, con
 
 /* Whether Shift (the one key the code asks for) is held on the X display the program runs on:
  * down is a SHORT with its high-order bit set, as Windows gives it; up, or no display, is 0.
- * nVirtKey is 64-bit, as the import declares it. */
-int32_t GetKeyState(int64_t nVirtKey)
+ * nVirtKey is 32-bit, as the import declares it. */
+int32_t GetKeyState(int32_t nVirtKey)
 {
     static const KeySym shift[] = {XK_Shift_L, XK_Shift_R};
     char map[32];

@@ -92,4 +92,25 @@ Public Class CalibrationTests
             Assert.Contains("Proposed = " & Format(ALBENO.modPublic.LocHeader.ZtoLLcoef(2), "000.0"), proposed)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub EachTabShowsThePositionItsDayTakes()
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Track.Wcg2)
+            gpe.Form.mnuCalLat.PerformClick()
+            Dim f As ALBENO.frmLatCal = ALBENO.My.MyProject.Forms.frmLatCal
+            Dim cal As ALBENO.LatCalType = ALBENO.modPublic.LatCal
+            ' Without an Argos fix, the first day listed takes the deploy position and the last one,
+            ' five days on, the pop-up position.
+            f.tabLatCal.Tabs.Item(1).Selected = True
+            f.cmbRecord.SelectedIndex = 1
+            f.tabLatCal.Tabs.Item(2).Selected = True
+            f.cmbRecord.SelectedIndex = f.cmbRecord.Items.Count - 1
+            Assert.Equal({0S, 1S}, {cal.entries(0).LocType, cal.entries(1).LocType})
+            f.tabLatCal.Tabs.Item(1).Selected = True
+            Assert.True(f.optLocationDeploy.Checked)
+            f.tabLatCal.Tabs.Item(2).Selected = True
+            Assert.True(f.optLocationPopup.Checked)
+        End Using
+    End Sub
 End Class

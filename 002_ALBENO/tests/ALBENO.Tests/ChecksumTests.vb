@@ -17,4 +17,10 @@ Public Class ChecksumTests
         Assert.Equal(&H4B37, crc)
         Assert.Equal(3580, LightLocFile.K(New Date(2020, 6, 10, 4, 52, 0), 10, {140, 135, 128, 118, 103, 83, 61, 40, 27}))
     End Sub
+
+    ''' <summary>The fields of a row are cut at its commas; a line with no comma is one whole field.</summary>
+    <Fact>
+    Public Sub ALineWithNoCommaIsOneField()
+        Assert.Equal("Index", ALBENO.modPublic.GetSubString("Index", 1S))
+    End Sub
 End Class

@@ -29,8 +29,9 @@ Public Class DapBatchTests
         Dim lines() As String = File.ReadAllLines(Path.Combine(Track.Folder, "tag-LightLoc.csv"))
         Dim names As List(Of String) = lines(0).Split(","c).ToList()
         Dim fixes = lines.Skip(1).Select(Function(l) l.Split(","c)).Where(Function(c) c(names.IndexOf("GeoLong")) <> "").ToList()
-        ' Each dusk is paired with the next dawn and each dawn with the next dusk; the last row has no partner.
-        Assert.Equal(Track.Rows - 1, fixes.Count)
+        ' Each dusk is paired with the next dawn and each dawn with the next dusk; the last row has no partner,
+        ' and the location filter takes out the pair at the 90th percentile of latitude MSD (the highest of 11).
+        Assert.Equal(Track.Rows - 2, fixes.Count)
         For Each c In fixes
             Assert.InRange(CDbl(c(names.IndexOf("GeoLong"))), LightLocFile.Lon - 1, LightLocFile.Lon + 1)
             Assert.InRange(CDbl(c(names.IndexOf("GeoLat"))), LightLocFile.Lat - 3, LightLocFile.Lat + 3)
@@ -57,6 +58,68 @@ Public Class DapBatchTests
             ALBENO.modPublic.LocHeader.Nloc = 0
             gpe.Form.FileDrop(Path.Combine(Track.Folder, "again.wcg2"))
             Assert.Equal(loaded, Messages())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFileOfTheSouthernHemisphereShowsItAfterANorthernOne()
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Track.Wcg2)
+            Assert.True(gpe.Form.optHemisphereN.Checked)
+            ALBENO.modPublic.LocHeader.Hemisphere = 1
+            ALBENO.modPublic.wcgPath = AlbenoRun.NewFolder()
+            ALBENO.modPublic.wcgFile = "south.wcg2"
+            gpe.Form.mnuFileSave_Click(Nothing, Nothing)
+            gpe.Form.FileDrop(Path.Combine(ALBENO.modPublic.wcgPath, "south.wcg2"))
+            Assert.True(gpe.Form.optHemisphereS.Checked)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A .wcg2 of the older format (its records' Type a DawnDuskType) is converted as it loads, its
+    ''' original kept as .oldFormat.wcg2; when that name is taken, the file is left as it is.
+    ''' </summary>
+    <Fact>
+    Public Sub AnOldFormatFileWhoseBackupNameIsTakenIsLeftAsItIs()
+        Dim folder As String = AlbenoRun.NewFolder()
+        Dim old As String = Path.Combine(folder, "old.wcg2"), taken As String = Path.Combine(folder, "old.oldFormat.wcg2")
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Track.Wcg2)
+            Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+            Using fs As New FileStream(old, FileMode.Create)
+                bf.Serialize(fs, ALBENO.modPublic.LocHeader)
+                For i As Integer = 0 To ALBENO.modPublic.LocHeader.Nloc - 1
+                    Dim m As ALBENO.V4LocFormat = ALBENO.modPublic.LocMessage(i)
+                    bf.Serialize(fs, New ALBENO.VxLocFormat With {.Record = m.Record, .Dawn = m.Dawn, .Dusk = m.Dusk, .Type = CType(m.Type, ALBENO.DawnDuskType), .MidSomething = m.MidSomething})
+                Next
+                bf.Serialize(fs, ALBENO.modPublic.LatCal)
+            End Using
+            File.WriteAllText(taken, "an earlier original")
+            Dim before() As Byte = File.ReadAllBytes(old)
+            Using boxes As New MessageBoxes("OK")
+                gpe.Form.FileDrop(old)
+                Assert.Equal({"File Conversion"}, boxes.Captions)
+            End Using
+            Assert.Equal(before, File.ReadAllBytes(old))
+            Assert.Equal("an earlier original", File.ReadAllText(taken))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASaveThatFailsAsTheWindowClosesKeepsTheWindowAndTheBackup()
+        Dim folder As String = AlbenoRun.NewFolder()
+        File.Copy(Track.Wcg2, Path.Combine(folder, "tag.wcg2"))
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Path.Combine(folder, "tag.wcg2"))
+            ' The session is to be saved in a folder that is gone.
+            ALBENO.modPublic.wcgPath = Path.Combine(folder, "gone")
+            ALBENO.modPublic.Dirty = True
+            Using boxes As New MessageBoxes("Yes", "OK")
+                gpe.Form.Close()
+                Assert.Equal({"Application Close", "Application Close"}, boxes.Captions)
+            End Using
+            Assert.True(gpe.Form.Visible)
+            Assert.True(File.Exists(Path.Combine(folder, "tag.wcgb")))
         End Using
     End Sub
 End Class

@@ -104,6 +104,36 @@ Public Class MessageEditTests
             EditFilter(gpe, Sub(f) f.chkLatMSD.Checked = False)
             Assert.All(inPlay, Sub(i) Assert.DoesNotContain("LatMSD", m(i).Comments))
             Assert.Contains(inPlay, Function(i) Not m(i).UserRejected)
+            ' A limit with tenths keeps them: one just above the least latitude error is not taken as 1.
+            Dim limit As Decimal = Math.Floor(inPlay.Min(Function(i) m(i).LatMSD) * 10) / 10 + 0.1D
+            EditFilter(gpe, Sub(f)
+                                f.chkLatMSD.Checked = True
+                                f.udLatMSD.Value = limit
+                            End Sub)
+            Assert.All(inPlay, Sub(i) Assert.Equal(m(i).LatMSD >= limit, m(i).Comments.Contains("LatMSD >")))
+        End Using
+    End Sub
+
+    ''' <summary>Clean up > Filter poor locations: a message rejected by hand stays rejected, and
+    ''' with every message rejected there is nothing to take the limits from, so they stay.</summary>
+    <Fact>
+    Public Sub FilterPoorLocationsKeepsAHandRejectionAndRunsWithNoMessageInPlay()
+        Using gpe As New GpeSession()
+            gpe.Form.FileDrop(Track.Wcg2)
+            Dim m() As ALBENO.V4LocFormat = ALBENO.modPublic.LocMessage
+            Dim n As Integer = ALBENO.modPublic.LocHeader.Nloc
+            ' The message of least latitude error passes the filter's tests.
+            Dim best As Integer = Enumerable.Range(0, n).Where(Function(i) Not m(i).Rejected).OrderBy(Function(i) m(i).LatMSD).First()
+            ALBENO.modPublic.CLoc = best
+            gpe.Form.cmdRejectMessage.PerformClick()
+            gpe.Form.mnuFilter.PerformClick()
+            Assert.True(m(best).UserRejected)
+            Assert.Equal("", m(best).Comments)
+
+            Dim limit As Single = ALBENO.modPublic.LocHeader.Filter.MaxLatMSD
+            For i As Integer = 0 To n - 1 : m(i).Rejected = True : Next
+            gpe.Form.mnuFilter.PerformClick()
+            Assert.Equal(limit, ALBENO.modPublic.LocHeader.Filter.MaxLatMSD)
         End Using
     End Sub
 End Class
