@@ -3,6 +3,7 @@ using System.IO;
 using SyneNia.UKFSSTDriver.Properties;
 using System.Data;
 using System.Globalization;
+using System.Linq;
 using System.Windows.Forms;
 using log4net;
 
@@ -36,8 +37,8 @@ namespace SyneNia.UKFSSTDriver
         {
 
             int ii = 0;
-            // The rest of the method reads param directly, so paramBase must be a KFTrackParam.
-            KFTrackParam param = (KFTrackParam)paramBase;
+            // A null paramBase gets the default KFTrackParam; any other must be a KFTrackParam.
+            KFTrackParam param = (KFTrackParam)paramBase ?? new KFTrackParam();
 
             //If the files exists lets delete it and start over
             if (File.Exists(outputFile))
@@ -62,7 +63,8 @@ namespace SyneNia.UKFSSTDriver
                 writer.Write("\n#");
                 writer.Write(DateTime.Now.ToString("ddd MMM dd HH:mm:ss yyyy"));
                 writer.Write("\n# Number of data points\n  ");
-                writer.Write(dt.Rows.Count);
+                // Rows whose fields are all empty are left out below, and so of the count.
+                writer.Write(dt.Rows.Cast<DataRow>().Count(r => !Array.TrueForAll(r.ItemArray, o => o is DBNull)));
                 writer.Write("\n#\n# 1 if first point is true release position; 0 otherwise\n  ");
                 writer.Write(param.FixFirst ? "1" : "0");
                 writer.Write("\n#\n# 1 if last point is true recapture position; 0 otherwise\n  ");
@@ -144,8 +146,7 @@ namespace SyneNia.UKFSSTDriver
                 foreach (DataRow row in dt.Rows)
                 {
                     // A row whose CompiledDate fails is tolerated only when every field is DBNull.
-                    // Such a row is logged and gets no date, but its separator and position fields
-                    // are still written.
+                    // Such a row is logged and left out of the file.
                     if (row.Table.Columns.Contains("CompiledDate"))
                     {
                         try
@@ -169,6 +170,7 @@ namespace SyneNia.UKFSSTDriver
                                 }
                             }
                             log.Info("Null line found.", ex);
+                            continue;
                         }
                     }
                     else

@@ -123,19 +123,16 @@ namespace SyneNia.UKFSSTDriver
             // a later OperationSuccess sets it back to true.
             EndedWithSuccess = true;
 
-            UKFSSTComForm comForm = new UKFSSTComForm();
+            using UKFSSTComForm comForm = new UKFSSTComForm();
             comForm.Show();
 
-            // If no COM client has subscribed to ProgressReportCB, the event is null and raising
-            // it throws a NullReferenceException. The same holds for every callback event below.
-            ProgressReportCB("Executing filter", 0, 1);
+            // A callback event that no COM client has subscribed to is not raised, here and below.
+            ProgressReportCB?.Invoke("Executing filter", 0, 1);
 
             try
             {
                 FileInfo fi = new FileInfo(trackCSVFile);
-                // Replace removes every occurrence of the extension text in the name, not only the
-                // one at the end.
-                string name = fi.Name.Replace(fi.Extension, "");
+                string name = Path.GetFileNameWithoutExtension(fi.Name);
 
                 cancel = false;
                 // This object is passed as the progress reporter, so the child process's output
@@ -195,7 +192,7 @@ namespace SyneNia.UKFSSTDriver
             ErrorString = errorMessage;
             EndedWithSuccess = false;
             log.Error(ErrorString);
-            ReportErrorCB(errorMessage);
+            ReportErrorCB?.Invoke(errorMessage);
         }
 
 
@@ -204,7 +201,7 @@ namespace SyneNia.UKFSSTDriver
             log.Info("Operation success");
 
             EndedWithSuccess = true;
-            OperationSuccessCB();
+            OperationSuccessCB?.Invoke();
         }
 
         public void ProgressReport(string report, int step, int max)
@@ -212,7 +209,7 @@ namespace SyneNia.UKFSSTDriver
 
             log.Debug(report + " " + step + "/" + max);
 
-            ProgressReportCB(report, step, max);
+            ProgressReportCB?.Invoke(report, step, max);
         }
 
         /// <summary>
@@ -252,21 +249,21 @@ namespace SyneNia.UKFSSTDriver
         {
             log.Info(report);
 
-            ReportCB(report);
+            ReportCB?.Invoke(report);
         }
 
         public void AddLayer()
         {
             log.Info("New subtask");
 
-            AddLayerCB();
+            AddLayerCB?.Invoke();
         }
 
         public void RemoveLayer()
         {
             log.Info("Subtask complete");
 
-            RemoveLayerCB();
+            RemoveLayerCB?.Invoke();
         }
 
 
@@ -274,7 +271,7 @@ namespace SyneNia.UKFSSTDriver
         {
             log.Info("Process aborted.");
 
-            ProcessAbortedCB();
+            ProcessAbortedCB?.Invoke();
         }
 
         /// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using SyneNia.UKFSSTDriver;
 using SyneNia.UKFSSTDriver.Properties;
@@ -111,6 +112,35 @@ public class KFTrackRunTests
         Assert.Contains("There was an error in the par file.", runner.Error);
     }
 
+    // With no parameter set, the dat file is written from the default one.
+    [Fact]
+    public void DatFileWithoutParametersIsWrittenFromTheDefaults()
+    {
+        DataTable dt = Nominal(200, 20, 201, 21).Tables[0];
+        string withNull = Path.GetTempFileName(), withDefaults = Path.GetTempFileName();
+
+        new KFTrackDatFileMaker().MakeInput(null, new Reporter(), dt, withNull, null, "", "track");
+        new KFTrackDatFileMaker().MakeInput(null, new Reporter(), dt, withDefaults, new KFTrackParam(), "", "track");
+
+        // the second line is the time of writing
+        Assert.Equal(File.ReadAllLines(withDefaults).Skip(2), File.ReadAllLines(withNull).Skip(2));
+    }
+
+    // A row with every field empty is left out of the positions and of their count.
+    [Fact]
+    public void AnEmptyRowIsLeftOutOfTheDatFileAndItsCount()
+    {
+        DataTable dt = Nominal(200, 20, 201, 21).Tables[0];
+        dt.Rows.InsertAt(dt.NewRow(), 1);
+        string dat = Path.GetTempFileName();
+
+        new KFTrackDatFileMaker().MakeInput(null, new Reporter(), dt, dat, new KFTrackParam(), "", "track");
+
+        string text = File.ReadAllText(dat);
+        Assert.Contains("# Number of data points\n  2\n", text);
+        Assert.EndsWith("(last three optional)\n  1\t3\t2010\t200.0000\t20.0000\n  3\t3\t2010\t201.0000\t21.0000\n  \n", text);
+    }
+
     // Import finds the file named from the parameter set's switches; with no parameters and no saved
     // XML, it takes the first mpt file and decodes the switches back from its name.
     [Fact]
@@ -164,5 +194,45 @@ public class KFTrackRunTests
         Assert.Equal(5, csv.Length);
         Assert.Contains("201.75", csv[4]);
         Assert.True(File.Exists(Path.Combine(dir, "t.kml")));
+    }
+
+    // A COM caller need not subscribe to any callback.
+    [Fact]
+    public void TheCOMClassRunsKFTrackWithNoCallbackSubscribed()
+    {
+        Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
+        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        string track = Path.Combine(dir, "track.csv");
+        File.WriteAllText(track, "Date,Longitude,Latitude\n3/1/2010,200.5,20.25\n3/3/2010,201,21\n");
+        KFTrackParam result;
+
+        Assert.Equal(0, new KFilterCOMClass().RunKFTrackFilter(track, new KFTrackParam { D = 345 }, out result, "no", Path.Combine(dir, "t.csv")));
+
+        Assert.Equal(345, result.D);
+        Assert.Equal(4, File.ReadAllLines(Path.Combine(dir, "t.csv")).Length);
+    }
+
+    // A filter program that writes nothing: the caller learns why the run failed, also with no
+    // subscriber to the error callback.
+    [Fact]
+    public void TheRunnersErrorReachesACOMCallerThatTakesNoErrorCallback()
+    {
+        Settings.Default.KFTrackExeFile = "/bin/true";
+        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        string track = Path.Combine(dir, "track.csv");
+        File.WriteAllText(track, "Date,Longitude,Latitude\n3/1/2010,200.5,20.25\n3/3/2010,201,21\n");
+        KFilterCOMClass com = new KFilterCOMClass();
+        com.ProgressReportCB += (r, step, max) => { };
+        com.OperationSuccessCB += () => { };
+        com.ReportCB += r => { };
+        com.AddLayerCB += () => { };
+        com.RemoveLayerCB += () => { };
+        KFTrackParam result;
+
+        ApplicationException ex = Assert.Throws<ApplicationException>(() => com.RunKFTrackFilter(track, new KFTrackParam(), out result, "no", "no"));
+
+        Assert.Equal("Process did not end successfully: No mpt_*.out file was found, application looking for mpt_001011110.dat", ex.Message);
     }
 }
