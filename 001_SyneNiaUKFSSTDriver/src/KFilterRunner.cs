@@ -167,10 +167,9 @@ namespace SyneNia.UKFSSTDriver
                                     {
                                         // This format allows no other shape, for example "3/7/2012
                                         // 1:05:00 PM". A value the text driver has already typed
-                                        // as a DateTime is converted to text by ToString in the
-                                        // current culture, so on a machine whose culture does not
-                                        // match this pattern the parse fails.
-                                        DateTime cmp = DateTime.ParseExact(dr["Date"].ToString(), "M/d/yyyy h:mm:ss tt", CultureInfo.InvariantCulture);
+                                        // as a DateTime is converted to text in the en-US culture,
+                                        // which writes this pattern whatever the machine's culture.
+                                        DateTime cmp = DateTime.ParseExact(Convert.ToString(dr["Date"], new CultureInfo("en-US")), "M/d/yyyy h:mm:ss tt", CultureInfo.InvariantCulture);
                                         dr[COL_COMPOSITE_DATE] = cmp;
                                     }
                                     catch (Exception e2)

@@ -659,8 +659,8 @@ namespace SyneNia.UKFSSTDriver {
         private static String GetReynoldsSSTURL(DateTime minDate, DateTime maxDate,
                 double minLat, double maxLat, double minLong, double maxLong, String sstURL) {
             StringBuilder sb = new StringBuilder(sstURL);
-            sb.Append("?lon1=").Append(minLong).Append("&lon2=").Append(maxLong);
-            sb.Append("&lat1=").Append(minLat).Append("&lat2=").Append(maxLat);
+            sb.Append("?lon1=").Append(minLong.ToString(CultureInfo.InvariantCulture)).Append("&lon2=").Append(maxLong.ToString(CultureInfo.InvariantCulture));
+            sb.Append("&lat1=").Append(minLat.ToString(CultureInfo.InvariantCulture)).Append("&lat2=").Append(maxLat.ToString(CultureInfo.InvariantCulture));
             // The day of the year is sent counting from zero, so Jan 1 is sent as 0.
             sb.Append("&year1=").Append(minDate.Year).Append("&day1=")
                 .Append(minDate.DayOfYear - 1);
@@ -865,7 +865,7 @@ namespace SyneNia.UKFSSTDriver {
             String spatialStr = new String((char[])attribute);
             // Only the number before the first space in spatial_resolution is parsed. If the text
             // has no space, IndexOf returns -1 and Substring throws.
-            float spatialResolution = Convert.ToSingle(spatialStr.Substring(0, spatialStr.IndexOf(" ")));
+            float spatialResolution = Convert.ToSingle(spatialStr.Substring(0, spatialStr.IndexOf(" ")), CultureInfo.InvariantCulture);
 
             attribute = reader.GetAttribute("start_date");
             if (attribute == null) {
@@ -1046,16 +1046,16 @@ namespace SyneNia.UKFSSTDriver {
                         if ((short)((short[,,])wholeShortsArr)[0, i, j] != fillValue) {
                             linesCount++;
 
-                            sw.Write(latArr[i].ToString("###.###"));
+                            sw.Write(latArr[i].ToString("###.###", CultureInfo.InvariantCulture));
                             sw.Write("\t");
-                            sw.Write(lonFloat.ToString("###.###"));
+                            sw.Write(lonFloat.ToString("###.###", CultureInfo.InvariantCulture));
 
                             sw.Write("\t");
                             // The stored short is unpacked as value * scale_factor + add_offset.
                             // This gives Kelvin, and 273.15 is taken off for Celsius. For example,
                             // with a scale of 0.01 and an offset of 273.15, the value 2000 gives
                             // 20.00.
-                            sw.WriteLine((((short[,,])wholeShortsArr)[0, i, j] * scaleFactor + addOffest - 273.15f).ToString("#0.##"));
+                            sw.WriteLine((((short[,,])wholeShortsArr)[0, i, j] * scaleFactor + addOffest - 273.15f).ToString("#0.##", CultureInfo.InvariantCulture));
                         }
                     }
                 }

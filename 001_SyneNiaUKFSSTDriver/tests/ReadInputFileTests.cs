@@ -1,6 +1,8 @@
 using System;
 using System.Data;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using SyneNia.UKFSSTDriver;
 using Xunit;
 
@@ -37,6 +39,20 @@ public class ReadInputFileTests
         Assert.Equal(349.5, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_LONGITUDE]));
         Assert.Equal(20.25, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_LATITUDE]));
         Assert.Equal(18.5, Convert.ToDouble(dt.Rows[0][KFilterRunner.COL_SST]));
+    }
+
+    // A single Date column that the driver types as dates is dated also where the culture is not en-US.
+    [Fact]
+    public void DatesTypedByTheDriverAreReadInAnyCulture()
+    {
+        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+        DataTable dt;
+        try { dt = Read("Date,Longitude,Latitude,SST\n3/7/2012 1:05:00 PM,-10.5,20.25,18.5\n3/8/2012 2:10:00 AM,-11,21,18\n"); }
+        finally { Thread.CurrentThread.CurrentCulture = culture; }
+
+        Assert.Equal(new DateTime(2012, 3, 7, 13, 5, 0), dt.Rows[0][KFilterRunner.COL_COMPOSITE_DATE]);
+        Assert.Equal(new DateTime(2012, 3, 8, 2, 10, 0), dt.Rows[1][KFilterRunner.COL_COMPOSITE_DATE]);
     }
 
     // A *.GPE.csv track is read through a copy beside it, also in a folder whose path has capitals.
