@@ -1,5 +1,6 @@
 using System;
 using System.Xml.Serialization;
+using System.Globalization;
 using System.IO;
 using System.Text;
 using log4net;
@@ -272,13 +273,13 @@ namespace SyneNia.UKFSSTDriver
                         //next negative log likelihood
                         indexInString = currLine.IndexOf("=", indexInString + 1);
                         paramStringRead = currLine.Substring(indexInString + 1, currLine.IndexOf(" ", indexInString + 2) - indexInString - 1);
-                        NegLogLike = Double.Parse(paramStringRead.Trim());
+                        NegLogLike = Double.Parse(paramStringRead.Trim(), CultureInfo.InvariantCulture);
 
                         //next gradient comp
                         indexInString = currLine.IndexOf("=", indexInString + 1);
                         // The last value runs to the end of the line.
                         paramStringRead = currLine.Substring(indexInString + 1);
-                        MaxGradComp = Double.Parse(paramStringRead.Trim());
+                        MaxGradComp = Double.Parse(paramStringRead.Trim(), CultureInfo.InvariantCulture);
 
                         Converges = MaxGradComp <= CONVERGENCE_CRITERIA;
 
@@ -396,7 +397,7 @@ namespace SyneNia.UKFSSTDriver
                     string paramStringRead = lines[i].Trim();
                     paramStringRead = paramStringRead.Substring(paramStringRead.LastIndexOfAny(new char[] { ' ' })).Trim();
 
-                    if (double.TryParse(paramStringRead, out stdDev))
+                    if (double.TryParse(paramStringRead, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out stdDev))
                     {
                         return stdDev;
                     }
@@ -416,7 +417,7 @@ namespace SyneNia.UKFSSTDriver
                 if (file[i].Contains(parameter + ":"))
                 {
                     double result;
-                    if (double.TryParse(file[i + 1], out result))
+                    if (double.TryParse(file[i + 1], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out result))
                     {
                         return result;
                     }

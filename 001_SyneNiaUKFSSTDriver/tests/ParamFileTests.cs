@@ -1,5 +1,7 @@
 using System;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using SyneNia.UKFSSTDriver;
 using Xunit;
 
@@ -58,6 +60,17 @@ public class ParamFileTests
             new[] { p.U, p.V, p.D, p.BX, p.BY, p.SX, p.SY, p.A0, p.B0, p.BSST, p.SSST, p.R });
         Assert.Equal(new[] { 0.05, 0.025, 10, 0.001, 0.002, 0.03, 0.04 },
             new[] { p.UStdDev, p.VStdDev, p.DStdDev, p.A0StdDev, p.B0StdDev, p.BSSTStdDev, p.SSSTStdDev });
+    }
+
+    // The filters write decimal points, which are read as such also where the culture writes
+    // decimal commas.
+    [Fact]
+    public void AParAndStdPairAreReadInACommaCulture()
+    {
+        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+        try { AParAndStdPairFillTheUKFSSTParameters(); }
+        finally { Thread.CurrentThread.CurrentCulture = culture; }
     }
 
     [Fact]
