@@ -60,7 +60,7 @@ namespace SyneNia.UKFSSTDriver
             }
 
             List<string> files = new List<string>();
-            ZipInputStream s = new ZipInputStream(File.OpenRead(zipPathAndFile));
+            using ZipInputStream s = new ZipInputStream(File.OpenRead(zipPathAndFile));
             ZipEntry theEntry;
             while ((theEntry = s.GetNextEntry()) != null)
             {                
@@ -150,7 +150,7 @@ namespace SyneNia.UKFSSTDriver
 
             try
             {
-                ZipOutputStream s = new ZipOutputStream(File.Create((zipFileName)));
+                using ZipOutputStream s = new ZipOutputStream(File.Create((zipFileName)));
                 foreach (string file in files)
                 {
                     //get the file
@@ -159,7 +159,7 @@ namespace SyneNia.UKFSSTDriver
                     // Names ending in "/" become empty entries with no content read.
                     if (!file.EndsWith("/"))
                     {
-                        FileStream fs = File.OpenRead(file);
+                        using FileStream fs = File.OpenRead(file);
                         byte[] buffer = new byte[fs.Length];
                         fs.Read(buffer, 0, buffer.Length);
                         s.Write(buffer, 0, buffer.Length);
@@ -184,7 +184,7 @@ namespace SyneNia.UKFSSTDriver
         /// <returns></returns>
         public static string UnGZipFile(string gzipPathAndFile, string outputFolder, bool deleteZipFile)
         {
-            GZipInputStream s = new GZipInputStream(File.OpenRead(gzipPathAndFile));
+            using GZipInputStream s = new GZipInputStream(File.OpenRead(gzipPathAndFile));
 
             string directoryName = outputFolder;
             // Assumes a three-character ".gz" suffix and strips it. For example, "a.nc.gz" becomes

@@ -100,7 +100,7 @@ namespace SyneNia.UKFSSTDriver
                 // Serialized as KFTrackParam, so derived fields are not written. Any failure is
                 // rethrown as ApplicationException with the cause kept.
                 XmlSerializer s = new XmlSerializer(typeof(KFTrackParam));
-                TextWriter writer = new StreamWriter(fileName);
+                using TextWriter writer = new StreamWriter(fileName);
                 s.Serialize(writer, this);
                 writer.Close();
             }

@@ -548,7 +548,7 @@ namespace SyneNia.UKFSSTDriver
                 // The current directory is set again so kftrack.exe starts in the working folder
                 // and writes its outputs there.
                 Directory.SetCurrentDirectory(workingFolder);
-                Process kftrack = new Process();
+                using Process kftrack = new Process();
                 kftrack.StartInfo.FileName = Settings.Default.KFTrackExeFile;
                 kftrack.StartInfo.UseShellExecute = false;
                 kftrack.StartInfo.RedirectStandardOutput = true;

@@ -130,6 +130,7 @@ namespace SyneNia.UKFSSTDriver
             BXStdDev = GetStdFileParameter(lines, "bx");
             BYStdDev = GetStdFileParameter(lines, "by");
             bSSTStdDev = GetStdFileParameter(lines, "bsst");
+            rStdDev = GetStdFileParameter(lines, "radius");
 
             if (VarFlag == SOLSTICE)
             {
@@ -146,15 +147,15 @@ namespace SyneNia.UKFSSTDriver
         }
         
         /// <summary>
-        /// Any serialization or IO failure is logged and rethrown as ApplicationException. If
-        /// Serialize throws, the writer is left unclosed.
+        /// Any serialization or IO failure is logged and rethrown as ApplicationException; the
+        /// writer is closed either way.
         /// </summary>
         public override void SaveToXML(string fileName)
         {
             try
             {
                 XmlSerializer serializer = new XmlSerializer(typeof(UKFSSTParams));
-                System.IO.TextWriter writer = new System.IO.StreamWriter(fileName);
+                using System.IO.TextWriter writer = new System.IO.StreamWriter(fileName);
                 serializer.Serialize(writer, this);
                 writer.Close();
             }

@@ -373,7 +373,7 @@ namespace SyneNia.UKFSSTDriver
                 // The dat maker may have changed the current directory. ukfsst reads UKFSST.dat
                 // and writes its output in the current directory.
                 Directory.SetCurrentDirectory(folder);
-                Process p = new System.Diagnostics.Process();
+                using Process p = new System.Diagnostics.Process();
                 p.StartInfo.FileName = Properties.Settings.Default.UKFSSTExeFile; //exe full path
                 p.StartInfo.UseShellExecute = false; //so we can redirect
                 p.StartInfo.RedirectStandardOutput = true; //grab output

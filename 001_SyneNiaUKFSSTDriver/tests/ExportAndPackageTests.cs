@@ -80,6 +80,19 @@ public class ExportAndPackageTests
         Assert.False(File.Exists(zip + ".zip"));
     }
 
+    // Zipping leaves no input file open, so a file can be written again right after.
+    [Fact]
+    public void ZippedFilesCanBeWrittenAgainRightAfter()
+    {
+        string src = NewFolder();
+        File.WriteAllText(src + "RS2005074_2005081.txt", "10\t200\t25.5");
+        DatFileMaker.ZipFiles(new List<string> { src + "RS2005074_2005081.txt" }, src + "package");
+
+        File.WriteAllText(src + "RS2005074_2005081.txt", "11\t201\t24.5");
+
+        Assert.Equal("11\t201\t24.5", File.ReadAllText(src + "RS2005074_2005081.txt"));
+    }
+
     [Fact]
     public void AZipEntryOutsideTheFolderIsRefused()
     {
