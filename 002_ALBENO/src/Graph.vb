@@ -46,13 +46,16 @@ Public Class Graph
 
     ''' <summary>
     ''' Replaces the bitmap with one sized to the current picture box and returns the scale to pixel
-    ''' units. Callers must set the Scale fields again afterwards.
+    ''' units; the old bitmap and its Graphics are disposed once replaced. Callers must set the Scale
+    ''' fields again afterwards.
     ''' </summary>
     Public Sub Resize()
+        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         bm = Nothing
         bm = New Bitmap(pb.Width, pb.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
         pb.Image = bm
         gr = System.Drawing.Graphics.FromImage(bm)
+        oldGr.Dispose() : oldBm.Dispose()
         gr.Clear(pb.BackColor)
         ScaleHeight = pb.Height
         ScaleWidth = pb.Width
@@ -128,11 +131,11 @@ Public Class Graph
 
         If Vertical Then
             Dim format = New System.Drawing.StringFormat
-            ' Vertical text is still raised by its measured height, and Center moves it by half
-            ' that height.
+            ' Vertical text is still raised by its measured height, and Center moves it up by half
+            ' its length, the width it measures as a line.
             format.FormatFlags = System.Drawing.StringFormatFlags.DirectionVertical
 
-            If Center Then startY = startY - gr.MeasureString(t, f).Height / 2
+            If Center Then startY = startY - gr.MeasureString(t, f).Width / 2
             gr.DrawString(t, f, b, startX, startY - gr.MeasureString(t, f).Height, format)
 
         Else
@@ -265,9 +268,9 @@ Public Class Graph
         endX = (x.ToOADate - ScaleLeft) * pb.Width / ScaleWidth
         endY = (y - ScaleTop) * pb.Height / ScaleHeight
 
-        ' When the previous Y is more than a million pixels away, the call returns before drawing
-        ' or moving the pen position.
-        If Math.Abs(startY) > 1000000 Then Exit Sub
+        ' When the previous Y is more than a million pixels away, no segment is drawn from it, but
+        ' the pen position still moves to the new point.
+        If Math.Abs(startY) > 1000000 Then FirstPoint = True
         If Not FirstPoint Then gr.DrawLine(p, startX, startY, endX, endY)
         startX = endX
         startY = endY
@@ -290,8 +293,8 @@ Public Class Graph
     End Sub
 
     ''' <summary>
-    ''' These locals hide the pen-position fields, so a two-point line leaves the running pen
-    ''' position where it was.
+    ''' These locals hide the pen-position fields; the pen position is then set to the line's end,
+    ''' so a single-point Line that follows goes on from there.
     ''' </summary>
     Public Sub Line(ByVal x1 As Single, ByVal y1 As Single, ByVal x2 As Single, ByVal y2 As Single, ByVal p As Pen)
         On Error Resume Next
@@ -304,6 +307,7 @@ Public Class Graph
         endY = (y2 - ScaleTop) * pb.Height / ScaleHeight
 
         gr.DrawLine(p, startX, startY, endX, endY)
+        Me.startX = endX : Me.startY = endY
 
         FirstPoint = False
     End Sub
@@ -319,6 +323,7 @@ Public Class Graph
         endY = (y2 - ScaleTop) * pb.Height / ScaleHeight
 
         gr.DrawLine(p, startX, startY, endX, endY)
+        Me.startX = endX : Me.startY = endY
 
         FirstPoint = False
     End Sub
@@ -334,6 +339,7 @@ Public Class Graph
         endY = (y2.ToOADate - ScaleTop) * pb.Height / ScaleHeight
 
         gr.DrawLine(p, startX, startY, endX, endY)
+        Me.startX = endX : Me.startY = endY
 
         FirstPoint = False
     End Sub
@@ -395,13 +401,15 @@ Public Class Graph
     End Sub
 
     ''' <summary>
-    ''' Copies the other graph's image, so later drawing here does not change g. The scale settings
-    ''' are not copied.
+    ''' Copies the other graph's image, so later drawing here does not change g; this graph's old
+    ''' bitmap and Graphics are disposed. The scale settings are not copied.
     ''' </summary>
     Public Sub Load(ByVal g As Graph)
+        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         bm = CType(g.bm.Clone, Bitmap)
         pb.Image = bm
         gr = System.Drawing.Graphics.FromImage(bm)
+        oldGr.Dispose() : oldBm.Dispose()
         pb.Refresh()
     End Sub
 
@@ -468,19 +476,23 @@ Public Class Graph
     End Sub
 
     ''' <summary>
-    ''' Holds two separate snapshots, a normal one and a map one, chosen by UseMap.
+    ''' Holds two separate snapshots, a normal one and a map one, chosen by UseMap. The snapshot
+    ''' replaced is disposed.
     ''' </summary>
     Public Sub Save(Optional UseMap As Boolean = False)
+        If UseMap Then bmMap?.Dispose() Else bmSave?.Dispose()
         If UseMap Then bmMap = bm.Clone Else bmSave = bm.Clone
     End Sub
 
     Public Sub Restore(Optional UseMap As Boolean = False)
         ' Restores a clone, so the same snapshot can be restored many times. Calling this before
         ' the matching Save leaves nothing to clone and throws. The picture box is not refreshed
-        ' here.
+        ' here. The bitmap and Graphics replaced are disposed.
+        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         If UseMap Then bm = bmMap.Clone Else bm = bmSave.Clone
         pb.Image = bm
         gr = Graphics.FromImage(bm)
+        oldGr.Dispose() : oldBm.Dispose()
     End Sub
 
 End Class

@@ -119,6 +119,7 @@ Module Graphing
         ' Set after drawing; the tick positions above are computed in pixels and do not use this
         ' scale.
         Inner.ScaleWidth = TopValue - BottomValue
+        FontInfo.Dispose() : FontBrush.Dispose() : AxisPen.Dispose() : GridPen.Dispose()
 
     End Sub
 
@@ -200,13 +201,14 @@ Module Graphing
         Outer.Refresh()
 
         ' set the inner graph scale
-        Inner.ScaleTop = TopValue
-        ' Same scale whether or not inverted is set; inverted moves only the ticks, labels and
-        ' grid.
-        Inner.ScaleHeight = BottomValue - TopValue
+        Inner.ScaleTop = If(inverted, BottomValue, TopValue)
+        ' With inverted the scale is turned over as the ticks, labels and grid are, so BottomValue
+        ' maps to the top.
+        Inner.ScaleHeight = If(inverted, TopValue - BottomValue, BottomValue - TopValue)
 
         Inner.gr.DrawLine(AxisPen, 0, Inner.Height, 0, 0)
         Inner.Refresh()
+        FontInfo.Dispose() : FontBrush.Dispose() : AxisPen.Dispose() : GridPen.Dispose()
 
     End Sub
 
@@ -237,7 +239,7 @@ Module Graphing
         ' A zero step would never advance TickValue, so it becomes 1.
         If TickStep = 0 Then TickStep = 1
         ' add a little slop to the end of the for statement to ensure top value gets ticked
-        While TickValue <= TopValue * 1.001
+        While TickValue <= TopValue + 0.001 * (TopValue - BottomValue)
             ' Get Label
             LabelTop = Inner.Top + (Inner.Height - 1) * (1 - (TickValue - BottomValue) / (TopValue - BottomValue))
             LabelString = CStr(TickValue)
@@ -265,6 +267,7 @@ Module Graphing
             Outer.gPrint(title, Outer.Left + Outer.Width - Size.Height, Inner.Top + Inner.Height / 2, FontInfo, FontBrush, True, True)
         End If
         Outer.Refresh()
+        FontInfo.Dispose() : FontBrush.Dispose() : AxisPen.Dispose()
 
     End Sub
 

@@ -23,7 +23,7 @@ Partial Class frmGPE
         ' skips only that step and the rest of the record is still drawn.
         On Error GoTo lExit
         ' A negative CLoc means no message is selected, so nothing is drawn.
-        If CLoc < 0 Then Exit Sub
+        If CLoc < 0 Then savpen.Dispose() : Exit Sub
         mnuLongitude1.Enabled = (LocMessage(CLoc).Type = 3)
         'still something in the array
 
@@ -113,6 +113,7 @@ Partial Class frmGPE
         If LocMessage(CLoc).Dawn.Depth(0) = -50 Then 'data gone the depths won't be correct so we do something clever
             ' A first dawn depth of -50 means the per-sample depths are unusable. Only each
             ' period's min to max depth band is drawn, as a line when equal, else a hatched box.
+            Dim DepthBrush As New HatchBrush(HatchStyle.DiagonalCross, Color.Cyan, Color.White)
             With LocMessage(CLoc).Dawn
                 If .minDepth = .maxDepth Then 'same spot
                     savpen.Width = 2
@@ -123,7 +124,7 @@ Partial Class frmGPE
                     savpen.Color = Color.Red
                     savpen.Width = 1
                 Else
-                    gPlot.Rectangle(.timedate(0), (.minDepth + 40) / 2, .timedate(LocHeader.nLL - 1), (.maxDepth + 40) / 2, Pens.Cyan, New HatchBrush(HatchStyle.DiagonalCross, Color.Cyan, Color.White))
+                    gPlot.Rectangle(.timedate(0), (.minDepth + 40) / 2, .timedate(LocHeader.nLL - 1), (.maxDepth + 40) / 2, Pens.Cyan, DepthBrush)
                 End If
             End With
             With LocMessage(CLoc).Dusk
@@ -134,9 +135,10 @@ Partial Class frmGPE
                     savpen.Color = Color.Red
                     savpen.Width = 1
                 Else
-                    gPlot.Rectangle(.timedate(0), (.minDepth + 40) / 2, .timedate(LocHeader.nLL - 1), (.maxDepth + 40) / 2, Pens.Cyan, New HatchBrush(HatchStyle.DiagonalCross, Color.Cyan, Color.White))
+                    gPlot.Rectangle(.timedate(0), (.minDepth + 40) / 2, .timedate(LocHeader.nLL - 1), (.maxDepth + 40) / 2, Pens.Cyan, DepthBrush)
                 End If
             End With
+            DepthBrush.Dispose()
             ' Skips the per-sample depth crosses.
             GoTo maskcontinue
         End If
@@ -215,15 +217,17 @@ maskcontinue:
         'plot the sst if the file type provides it.
         If LocHeader.Source = 3 Or LocHeader.Source = 4 Or LocHeader.Source = 10 Or LocHeader.Source = 20 Or LocHeader.Source = 1 Then
             ' An unset Date converts to 0, so periods with no SST record are skipped.
+            Dim SSTPen As New Pen(Color.Blue, 2), SSTFont As New Font("Arial", 10), SSTBrush As New SolidBrush(Color.Blue)
             If LocMessage(CLoc).Dusk.SSTtime.ToOADate > 0 Then
                 ' One-hour blue bar at the SST depth, on the same (depth + 40) / 2 scale.
-                gPlot.Line(LocMessage(CLoc).Dusk.SSTtime, (LocMessage(CLoc).Dusk.SSTdepth + 40) / 2, LocMessage(CLoc).Dusk.SSTtime.AddHours(1), (LocMessage(CLoc).Dusk.SSTdepth + 40) / 2, New Pen(Color.Blue, 2))
-                gPlot.gPrint(Format(LocMessage(CLoc).Dusk.SST, "#0.00") & Chr(176) & "C", LocMessage(CLoc).Dusk.SSTtime, (LocMessage(CLoc).Dusk.SSTdepth + 40) / 2, New Font("Arial", 10), New SolidBrush(Color.Blue), False, False)
+                gPlot.Line(LocMessage(CLoc).Dusk.SSTtime, (LocMessage(CLoc).Dusk.SSTdepth + 40) / 2, LocMessage(CLoc).Dusk.SSTtime.AddHours(1), (LocMessage(CLoc).Dusk.SSTdepth + 40) / 2, SSTPen)
+                gPlot.gPrint(Format(LocMessage(CLoc).Dusk.SST, "#0.00") & Chr(176) & "C", LocMessage(CLoc).Dusk.SSTtime, (LocMessage(CLoc).Dusk.SSTdepth + 40) / 2, SSTFont, SSTBrush, False, False)
             End If
             If LocMessage(CLoc).Dawn.SSTtime.ToOADate > 0 Then
-                gPlot.Line(LocMessage(CLoc).Dawn.SSTtime, (LocMessage(CLoc).Dawn.SSTdepth + 40) / 2, LocMessage(CLoc).Dawn.SSTtime.AddHours(1), (LocMessage(CLoc).Dawn.SSTdepth + 40) / 2, New Pen(Color.Blue, 2))
-                gPlot.gPrint(Format(LocMessage(CLoc).Dawn.SST, "#0.00") & Chr(176) & "C", LocMessage(CLoc).Dawn.SSTtime, (LocMessage(CLoc).Dawn.SSTdepth + 40) / 2, New Font("Arial", 10), New SolidBrush(Color.Blue), False, False)
+                gPlot.Line(LocMessage(CLoc).Dawn.SSTtime, (LocMessage(CLoc).Dawn.SSTdepth + 40) / 2, LocMessage(CLoc).Dawn.SSTtime.AddHours(1), (LocMessage(CLoc).Dawn.SSTdepth + 40) / 2, SSTPen)
+                gPlot.gPrint(Format(LocMessage(CLoc).Dawn.SST, "#0.00") & Chr(176) & "C", LocMessage(CLoc).Dawn.SSTtime, (LocMessage(CLoc).Dawn.SSTdepth + 40) / 2, SSTFont, SSTBrush, False, False)
             End If
+            SSTPen.Dispose() : SSTFont.Dispose() : SSTBrush.Dispose()
         End If
 
         If LocMessage(CLoc).MidSomething <> Date.FromOADate(0) Then
@@ -351,6 +355,7 @@ maskcontinue:
         End If
 
         gPlot.Refresh()
+        savpen.Dispose()
         Exit Sub
 lExit:
         ' Returns to the statement after the one that raised the error.
