@@ -164,16 +164,24 @@ public class KFTrackRunTests
         Assert.Equal(KFilterParam.DAILY, param.VarFlag);
     }
 
+    // A track file with these rows, in a folder of its own.
+    private static string TrackFile(string rows)
+    {
+        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        string track = Path.Combine(dir, "track.csv");
+        File.WriteAllText(track, "Date,Longitude,Latitude\n" + rows);
+        return track;
+    }
+
     // What an outside caller does through COM: the run starts from the caller's parameters, every
     // callback reaches its subscriber, and the track is exported.
     [Fact]
     public void TheCOMClassRunsKFTrackFromTheCallersParametersAndExportsTheTrack()
     {
         Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
-        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-        Directory.CreateDirectory(dir);
-        string track = Path.Combine(dir, "track.csv");
-        File.WriteAllText(track, "Date,Longitude,Latitude\n3/1/2010,200.5,20.25\n3/3/2010,201,21\n3/5/2010,201.75,21.5\n");
+        string track = TrackFile("3/1/2010,200.5,20.25\n3/3/2010,201,21\n3/5/2010,201.75,21.5\n");
+        string dir = Path.GetDirectoryName(track);
         KFilterCOMClass com = new KFilterCOMClass();
         List<string> calls = new List<string>();
         com.ReportErrorCB += m => calls.Add("error " + m);
@@ -201,16 +209,14 @@ public class KFTrackRunTests
     public void TheCOMClassRunsKFTrackWithNoCallbackSubscribed()
     {
         Settings.Default.KFTrackExeFile = Path.Combine(Path.GetDirectoryName(typeof(KFTrackRunTests).Assembly.Location), "kftrack.exe");
-        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-        Directory.CreateDirectory(dir);
-        string track = Path.Combine(dir, "track.csv");
-        File.WriteAllText(track, "Date,Longitude,Latitude\n3/1/2010,200.5,20.25\n3/3/2010,201,21\n");
+        string track = TrackFile("3/1/2010,200.5,20.25\n3/3/2010,201,21\n");
         KFTrackParam result;
 
-        Assert.Equal(0, new KFilterCOMClass().RunKFTrackFilter(track, new KFTrackParam { D = 345 }, out result, "no", Path.Combine(dir, "t.csv")));
+        string csv = Path.Combine(Path.GetDirectoryName(track), "t.csv");
+        Assert.Equal(0, new KFilterCOMClass().RunKFTrackFilter(track, new KFTrackParam { D = 345 }, out result, "no", csv));
 
         Assert.Equal(345, result.D);
-        Assert.Equal(4, File.ReadAllLines(Path.Combine(dir, "t.csv")).Length);
+        Assert.Equal(4, File.ReadAllLines(csv).Length);
     }
 
     // A filter program that writes nothing: the caller learns why the run failed, also with no
@@ -219,10 +225,7 @@ public class KFTrackRunTests
     public void TheRunnersErrorReachesACOMCallerThatTakesNoErrorCallback()
     {
         Settings.Default.KFTrackExeFile = "/bin/true";
-        string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
-        Directory.CreateDirectory(dir);
-        string track = Path.Combine(dir, "track.csv");
-        File.WriteAllText(track, "Date,Longitude,Latitude\n3/1/2010,200.5,20.25\n3/3/2010,201,21\n");
+        string track = TrackFile("3/1/2010,200.5,20.25\n3/3/2010,201,21\n");
         KFilterCOMClass com = new KFilterCOMClass();
         com.ProgressReportCB += (r, step, max) => { };
         com.OperationSuccessCB += () => { };
