@@ -1,7 +1,5 @@
 using System;
-using System.Globalization;
 using System.IO;
-using System.Threading;
 using SyneNia.UKFSSTDriver;
 using Xunit;
 
@@ -67,10 +65,7 @@ public class ParamFileTests
     [Fact]
     public void AParAndStdPairAreReadInACommaCulture()
     {
-        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
-        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
-        try { AParAndStdPairFillTheUKFSSTParameters(); }
-        finally { Thread.CurrentThread.CurrentCulture = culture; }
+        CommaCulture.Run(AParAndStdPairFillTheUKFSSTParameters);
     }
 
     [Fact]

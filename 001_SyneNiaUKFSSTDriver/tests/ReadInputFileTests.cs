@@ -1,8 +1,6 @@
 using System;
 using System.Data;
-using System.Globalization;
 using System.IO;
-using System.Threading;
 using SyneNia.UKFSSTDriver;
 using Xunit;
 
@@ -45,11 +43,7 @@ public class ReadInputFileTests
     [Fact]
     public void DatesTypedByTheDriverAreReadInAnyCulture()
     {
-        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
-        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
-        DataTable dt;
-        try { dt = Read("Date,Longitude,Latitude,SST\n3/7/2012 1:05:00 PM,-10.5,20.25,18.5\n3/8/2012 2:10:00 AM,-11,21,18\n"); }
-        finally { Thread.CurrentThread.CurrentCulture = culture; }
+        DataTable dt = CommaCulture.Run(() => Read("Date,Longitude,Latitude,SST\n3/7/2012 1:05:00 PM,-10.5,20.25,18.5\n3/8/2012 2:10:00 AM,-11,21,18\n"));
 
         Assert.Equal(new DateTime(2012, 3, 7, 13, 5, 0), dt.Rows[0][KFilterRunner.COL_COMPOSITE_DATE]);
         Assert.Equal(new DateTime(2012, 3, 8, 2, 10, 0), dt.Rows[1][KFilterRunner.COL_COMPOSITE_DATE]);

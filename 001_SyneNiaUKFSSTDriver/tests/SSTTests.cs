@@ -1,12 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Globalization;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Reflection;
-using System.Threading;
 using System.Windows.Forms;
 using SyneNia.NetCDFInterface;
 using SyneNia.UKFSSTDriver;
@@ -146,10 +144,7 @@ public class SSTTests : IDisposable
     [Fact]
     public void NetcdfGridIsWrittenWithDecimalPointsInACommaCulture()
     {
-        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
-        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
-        try { NetcdfGridBecomesATextGridOfTheBoxAlsoAcross180(); }
-        finally { Thread.CurrentThread.CurrentCulture = culture; }
+        CommaCulture.Run(NetcdfGridBecomesATextGridOfTheBoxAlsoAcross180);
     }
 
     // The Reynolds server is asked for the box with decimal points also where the culture writes
@@ -158,11 +153,7 @@ public class SSTTests : IDisposable
     public void ReynoldsAddressHasDecimalPointsInACommaCulture()
     {
         MethodInfo url = typeof(UKFSSTDatFileMaker).GetMethod("GetReynoldsSSTURL", BindingFlags.NonPublic | BindingFlags.Static);
-        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
-        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
-        object address;
-        try { address = url.Invoke(null, new object[] { new DateTime(2010, 1, 1), new DateTime(2010, 1, 10), -5.5, 40.0, 195.5, 210.25, "http://host/x.py" }); }
-        finally { Thread.CurrentThread.CurrentCulture = culture; }
+        object address = CommaCulture.Run(() => url.Invoke(null, new object[] { new DateTime(2010, 1, 1), new DateTime(2010, 1, 10), -5.5, 40.0, 195.5, 210.25, "http://host/x.py" }));
 
         Assert.Equal("http://host/x.py?lon1=195.5&lon2=210.25&lat1=-5.5&lat2=40&year1=2010&day1=0&year2=2010&day2=9", address);
     }
