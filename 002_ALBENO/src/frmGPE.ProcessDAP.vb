@@ -17,9 +17,9 @@ Partial Friend Class frmGPE
         wcgFile = ""
         FileOpen(1, InputFile, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
         Dim Title As String = GetTitle(1)
-        Dim iColPTT As Short = findCol(Title, "Index")
+        Dim iColIndex As Short = findCol(Title, "Index")
         Dim iColDeployID As Short = findCol(Title, "DeployID")
-        Dim iColSource As Short = findCol(Title, "Ptt")
+        Dim iColPtt As Short = findCol(Title, "Ptt")
         Dim iColInstrument As Short = findCol(Title, "Instr")
         Dim iColLocSource As Short = findCol(Title, "Source")
         Dim iColDate As Short = findCol(Title, "Date")
@@ -45,9 +45,9 @@ Partial Friend Class frmGPE
         Dim iColSSTDepth As Short = findCol(Title, "SSTDepth")
         Dim iColSSTTemp As Short = findCol(Title, "SSTTemp")
         Dim iColType As Short = findCol(Title, "Type")
-        Dim iColDuskLL0 As Short = findCol(Title, "Delta")
-        Dim iColDuskMinZ As Short = findCol(Title, "MinDepth")
-        Dim iColDuskMaxZ As Short = findCol(Title, "MaxDepth")
+        Dim iColDelta As Short = findCol(Title, "Delta")
+        Dim iColMinDepth As Short = findCol(Title, "MinDepth")
+        Dim iColMaxDepth As Short = findCol(Title, "MaxDepth")
         Dim iColShallowAtt As Short = findCol(Title, "AttenShallow")
         Dim iColDeepAtt As Short = findCol(Title, "AttenDeep")
         Dim iColTravelMetric As Short = findCol(Title, "TravelMetric")
@@ -57,7 +57,7 @@ Partial Friend Class frmGPE
         Dim iColK As Short = findCol(Title, "K")
         Dim iColDeepestDepth As Short = findCol(Title, "Deepest")
         ' When there is no Deepest column, MaxDepth stands in.
-        If iColDeepestDepth = -1 Then iColDeepestDepth = iColDuskMaxZ
+        If iColDeepestDepth = -1 Then iColDeepestDepth = iColMaxDepth
         ' The K column carries each row's checksum. Without it no row could be verified, so the
         ' file is refused.
         If iColK = -1 Then
@@ -127,8 +127,8 @@ Partial Friend Class frmGPE
                 ' Each row starts its checksum from &HFFFF, so rows are checked independently.
                 TempID = &HFFFF
 
-                If iColPTT <> -1 Then
-                    LocMessage(iLLIndex).Record = Val(GetSubString(Text, iColPTT))
+                If iColIndex <> -1 Then
+                    LocMessage(iLLIndex).Record = Val(GetSubString(Text, iColIndex))
                 Else
                     LocMessage(iLLIndex).Record = iLLIndex
                 End If
@@ -145,7 +145,7 @@ Partial Friend Class frmGPE
                         LocHeader.StartDate = getDate(GetSubString(Text, iColDate))
                     End If
 
-                    LocHeader.CurrentId = Val(GetSubString(Text, iColSource))
+                    LocHeader.CurrentId = Val(GetSubString(Text, iColPtt))
                     ' This is the number of samples per row. PAT2 and DAP sources raise it to 12,
                     ' and every per-row loop below reads this many light and depth pairs.
                     LocHeader.nLL = 9   ' we might change this based on the source tag later
@@ -320,7 +320,7 @@ Partial Friend Class frmGPE
                             ' Delta is read into a Short, so a value above 32767 raises an error
                             ' and ends in NotProperInput. Example: 5 gives five minutes per
                             ' sample, and 90 gives 0:01:30.
-                            TimeOffset = Val(GetSubString(Text, iColDuskLL0))
+                            TimeOffset = Val(GetSubString(Text, iColDelta))
                             ' get the timedelta.  Values under 60 are minutes,
                             ' larger values are seconds
                             If TimeOffset < 60 Then
@@ -375,8 +375,8 @@ Partial Friend Class frmGPE
                                 End If
                             Next i
 
-                            .Dusk.minDepth = Val(GetSubString(Text, iColDuskMinZ))
-                            .Dusk.maxDepth = Val(GetSubString(Text, iColDuskMaxZ))
+                            .Dusk.minDepth = Val(GetSubString(Text, iColMinDepth))
+                            .Dusk.maxDepth = Val(GetSubString(Text, iColMaxDepth))
                             .Dusk.DeepestDailyDepth = Val(GetSubString(Text, iColDeepestDepth))
                             ' The day's deepest depth is never reported shallower than this row's
                             ' MaxDepth.
@@ -456,7 +456,7 @@ Partial Friend Class frmGPE
                                 .Dawn.Depth(0) = -50
                             End If
 
-                            TimeOffset = Val(GetSubString(Text, iColDuskLL0))
+                            TimeOffset = Val(GetSubString(Text, iColDelta))
                             ' get the timedelta.  Values under 60 are minutes,
                             ' larger values are seconds
                             If TimeOffset < 60 Then
@@ -500,8 +500,8 @@ Partial Friend Class frmGPE
 
                             ' Dawn rows use the same Delta, MinDepth and MaxDepth columns as Dusk
                             ' rows, despite the variable names.
-                            .Dawn.minDepth = Val(GetSubString(Text, iColDuskMinZ))
-                            .Dawn.maxDepth = Val(GetSubString(Text, iColDuskMaxZ))
+                            .Dawn.minDepth = Val(GetSubString(Text, iColMinDepth))
+                            .Dawn.maxDepth = Val(GetSubString(Text, iColMaxDepth))
                             .Dawn.DeepestDailyDepth = Val(GetSubString(Text, iColDeepestDepth))
                             .Dawn.DeepestDailyDepth = Math.Max(.Dawn.DeepestDailyDepth, .Dawn.maxDepth)
                             LocMessage(iLLIndex).DeepestDailyDepth = Math.Max(LocMessage(iLLIndex).DeepestDailyDepth, .Dawn.DeepestDailyDepth)
