@@ -7,9 +7,9 @@ Partial Friend Class frmGPE
 	Function calcLatMSDfromDDfits() As Single
 		Dim i As Short
 		Dim iZ As Short
-		Dim besterror, besteverror As singleBestCurrent
+		Dim besterror, bestLatitude As singleBestCurrent
 		Dim zenithDusk, zenithDawn, sDusk, SDawn As Date
-		Dim Dusk As singleDawnDusk
+		Dim offsetSum As singleDawnDusk
 		' Indexed by whole-degree zenith from minZ to maxZ, so maxZ must not exceed 110.
 		Dim ThisDawnDusk() As singleDawnDusk = New singleDawnDusk(110) {}
 		Dim thatDawnDusk() As singleDawnDusk = New singleDawnDusk(110) {}
@@ -44,7 +44,7 @@ Partial Friend Class frmGPE
 			' span of recorded readings.
 			If sDusk > LocMessage(CLoc).Dusk.TimeDate(LocHeader.nLL - 1) Or zenithDusk < LocMessage(CLoc).Dusk.TimeDate(0) Or zenithDawn > LocMessage(CLoc).Dawn.TimeDate(LocHeader.nLL - 1) Or SDawn < LocMessage(CLoc).Dawn.TimeDate(0) Then GoTo NextI
 
-			Dusk.Dawn = 0 : Dusk.Dusk = 0
+			offsetSum.Dawn = 0 : offsetSum.Dusk = 0
 			For iZ = LocHeader.minZ To LocHeader.maxZ
 				sDusk = sunset(dLat, Lon, LocMessage(CLoc).Dusk.TimeDate(4), CDbl(iZ))
 				CalcZenithDusk = solarzenith(dLat, Lon, sDusk, False)
@@ -59,7 +59,7 @@ Partial Friend Class frmGPE
 					Case 1
 						ThisDawnDusk(iZ).Dusk = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) / (1 + Math.Exp((CalcZenithDusk - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
 					Case 2
-						ThisDawnDusk(iZ).Dusk = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(CalcZenithDusk - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979)
+						ThisDawnDusk(iZ).Dusk = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(CalcZenithDusk - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI)
 				End Select
 
 				ToffsetDusk = Math.Abs((sDusk.ToOADate - LocMessage(CLoc).Dusk.LongFit.Time.ToOADate) * LocMessage(CLoc).Dusk.LongFit.Slope)
@@ -70,7 +70,7 @@ Partial Friend Class frmGPE
 				Else
 					thatDawnDusk(iZ).Dusk = 0
 				End If
-				Dusk.Dusk = Dusk.Dusk + (ThisDawnDusk(iZ).Dusk - thatDawnDusk(iZ).Dusk)
+				offsetSum.Dusk = offsetSum.Dusk + (ThisDawnDusk(iZ).Dusk - thatDawnDusk(iZ).Dusk)
 
 				SDawn = sunrise(dLat, Lon, LocMessage(CLoc).Dawn.TimeDate(4), CDbl(iZ))
 				CalcZenithDawn = solarzenith(dLat, Lon, SDawn, False)
@@ -80,14 +80,14 @@ Partial Friend Class frmGPE
 					Case 1
 						ThisDawnDusk(iZ).Dawn = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) / (1 + Math.Exp((CalcZenithDawn - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
 					Case 2
-						ThisDawnDusk(iZ).Dawn = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(CalcZenithDawn - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979)
+						ThisDawnDusk(iZ).Dawn = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(CalcZenithDawn - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI)
 				End Select
 				thatDawnDusk(iZ).Dawn = LocMessage(CLoc).Dawn.LongFit.DayLL * (1.0# - Math.Exp((SDawn.ToOADate - LocMessage(CLoc).Dawn.LongFit.Time.ToOADate) * LocMessage(CLoc).Dawn.LongFit.Slope))
-				Dusk.Dawn = Dusk.Dawn + (ThisDawnDusk(iZ).Dawn - thatDawnDusk(iZ).Dawn)
+				offsetSum.Dawn = offsetSum.Dawn + (ThisDawnDusk(iZ).Dawn - thatDawnDusk(iZ).Dawn)
 			Next iZ
 			'can do better than straight average if my test results are any measure, but this will do for now
-			LatOffsets(i).Dawn = Dusk.Dawn / (1 + LocHeader.maxZ - LocHeader.minZ)
-			LatOffsets(i).Dusk = Dusk.Dusk / (1 + LocHeader.maxZ - LocHeader.minZ)
+			LatOffsets(i).Dawn = offsetSum.Dawn / (1 + LocHeader.maxZ - LocHeader.minZ)
+			LatOffsets(i).Dusk = offsetSum.Dusk / (1 + LocHeader.maxZ - LocHeader.minZ)
 
 			If Math.Abs(LatOffsets(i).Dawn) > 99 Or Math.Abs(LatOffsets(i).Dusk) > 99 Then
 				LatMSD(i).Current = 9999
@@ -115,26 +115,26 @@ Partial Friend Class frmGPE
 
 				If LatMSD(i).Current < besterror.Current And LatNs(i).Current > 0 Then
 					besterror.Current = LatMSD(i).Current
-					besteverror.Current = dLat
+					bestLatitude.Current = dLat
 				End If
 			End If
 			LatMSD(i).Best = LatMSD(i).Current
 			LatNs(i).Best = LatNs(i).Current
 			LatLon(i).Best = LatLon(i).Current
-			besteverror.Best = besteverror.Current
+			bestLatitude.Best = bestLatitude.Current
 			besterror.Best = besterror.Current
 NextI:
 		Next dLat
 		Err.Clear()
 
-		calcLatMSDfromDDfits = besteverror.Best
+		calcLatMSDfromDDfits = bestLatitude.Best
 		CurrentLatRecord = CLoc
 	End Function
 
 	Public Sub DAPcleanup()
-		Dim slope As Double
-		Dim bestR2 As Double
-		Dim R2() As Double = New Double(1) {}
+		Dim residualWithoutNext As Double
+		Dim residualWithoutThis As Double
+		Dim fitCoef() As Double = New Double(1) {}
 		Dim iLoc, iLoc2, i, j As Short
 		Dim MinLL, mxLL As Short
 		Dim LLrng As Short
@@ -214,11 +214,11 @@ NextI:
 								' t)), the shape the fitted levels take in calcLatMSDfromDDfits.
 								yd(j) = Math.Log((LLrng - yd(j)) / LLrng)
 							Next j
-							R2(0) = 0
-							R2(1) = 0
+							fitCoef(0) = 0
+							fitCoef(1) = 0
 							' The two fits leave out reading i and then reading i+1; their results
 							' decide which of the pair is negated.
-							LeastSqX1.polyfit(n, 2, xd, yd, R2, bestR2)
+							LeastSqX1.polyfit(n, 2, xd, yd, fitCoef, residualWithoutThis)
 							n = 0
 							LLrng = 0
 							For j = 0 To LocHeader.nLL - 1
@@ -233,10 +233,10 @@ NextI:
 							For j = 0 To n - 1
 								yd(j) = Math.Log((LLrng - yd(j)) / LLrng)
 							Next j
-							R2(0) = 0
-							R2(1) = 0
-							LeastSqX1.polyfit(n, 2, xd, yd, R2, slope)
-							If bestR2 < slope Then
+							fitCoef(0) = 0
+							fitCoef(1) = 0
+							LeastSqX1.polyfit(n, 2, xd, yd, fitCoef, residualWithoutNext)
+							If residualWithoutThis < residualWithoutNext Then
 								' A negated reading is skipped by every later "> 0" test but keeps
 								' its magnitude.
 								DawnDuskC.LL(i) *= -1

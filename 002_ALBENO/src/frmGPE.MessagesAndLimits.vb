@@ -186,8 +186,8 @@ Partial Friend Class frmGPE
         Dim j As Short
         Dim tmin As Short
         Dim tmax As Short
-        Dim tsingle As Single
-        Dim bestF As Single
+        Dim bestLatitude As Single
+        Dim bestMSD As Single
 
         tmin = -160 'In twice latitude
         If CDbl(fraHemisphere.Tag) = 0 Then tmin = -10
@@ -195,13 +195,13 @@ Partial Friend Class frmGPE
         If CDbl(fraHemisphere.Tag) = 1 Then tmax = 10
 
         Do
-            bestF = 99999.0# 'largest value of error
-            tsingle = tmin / 2 'In latitude
+            bestMSD = 99999.0# 'largest value of error
+            bestLatitude = tmin / 2 'In latitude
             For j = tmin To tmax
                 If (LatNs(j + 160).Best > 0) Then
-                    If LatMSD(j + 160).Best < bestF Then
-                        bestF = LatMSD(j + 160).Best
-                        tsingle = j / 2
+                    If LatMSD(j + 160).Best < bestMSD Then
+                        bestMSD = LatMSD(j + 160).Best
+                        bestLatitude = j / 2
                     End If
                 End If
             Next j
@@ -209,8 +209,8 @@ Partial Friend Class frmGPE
             ' A hemisphere tag of 0 limits the search to -5..80 degrees and 1 to -80..5. If the
             ' best falls on 5 or -5, the search is repeated once over the full range. The second
             ' pass always exits because both limits are then full. If no step has a positive
-            ' count, tsingle stays at tmin / 2.
-            If (tsingle <> 5 And tsingle <> -5) Or (tmin = -160 And tmax = 160) Then Exit Do
+            ' count, bestLatitude stays at tmin / 2.
+            If (bestLatitude <> 5 And bestLatitude <> -5) Or (tmin = -160 And tmax = 160) Then Exit Do
             tmin = -160 : tmax = 160
         Loop
 
@@ -220,11 +220,11 @@ Partial Friend Class frmGPE
         flxMessage.set_TextMatrix(CLoc + 1, 14, "")
 
         'We now compute south limit of the track in latitude degrees:
-        bestF = LatMSD(tsingle * 2 + 160).Best  'Min Mean Square distance
+        bestMSD = LatMSD(bestLatitude * 2 + 160).Best  'Min Mean Square distance
         LocMessage(CLoc).LatSouth = -80
-        tmin = tsingle * 2
+        tmin = bestLatitude * 2
         Do While tmin >= -160
-            If LatMSD(tmin + 160).Best > bestF * 2 Or LatNs(tmin + 160).Best <= 0 Then
+            If LatMSD(tmin + 160).Best > bestMSD * 2 Or LatNs(tmin + 160).Best <= 0 Then
                 ' When the stopping step holds 9999 or no count, the limit moves back one step
                 ' toward the best latitude.
                 If LatMSD(tmin + 160).Best = 9999 Or LatNs(tmin + 160).Best <= 0 Then
@@ -240,9 +240,9 @@ Partial Friend Class frmGPE
         flxMessage.set_TextMatrix(CLoc + 1, 13, LocMessage(CLoc).LatSouth)
         'We now compute north limit of the track in latitude degrees:
         LocMessage(CLoc).LatNorth = 80
-        tmin = tsingle * 2
+        tmin = bestLatitude * 2
         Do While tmin <= 160
-            If LatMSD(tmin + 160).Best > bestF * 2 Or LatNs(tmin + 160).Best <= 0 Then
+            If LatMSD(tmin + 160).Best > bestMSD * 2 Or LatNs(tmin + 160).Best <= 0 Then
                 ' Unlike the south walk, this step back happens only when tmin is above zero.
                 If (LatMSD(tmin + 160).Best = 9999 Or LatNs(tmin + 160).Best <= 0) And tmin > 0 Then
                     tmin = tmin - 1
@@ -255,16 +255,16 @@ Partial Friend Class frmGPE
         flxMessage.set_TextMatrix(CLoc + 1, 14, LocMessage(CLoc).LatNorth)
 
         Dim tstring As String
-        If tsingle >= 0 Then
-            flxMessage.set_TextMatrix(CLoc + 1, 10, CStr(System.Math.Abs(tsingle)) + "N")
+        If bestLatitude >= 0 Then
+            flxMessage.set_TextMatrix(CLoc + 1, 10, CStr(System.Math.Abs(bestLatitude)) + "N")
         Else
-            flxMessage.set_TextMatrix(CLoc + 1, 10, CStr(System.Math.Abs(tsingle)) + "S")
+            flxMessage.set_TextMatrix(CLoc + 1, 10, CStr(System.Math.Abs(bestLatitude)) + "S")
         End If
-        flxMessage.set_TextMatrix(CLoc + 1, 11, Format(LatMSD(tsingle * 2 + 160).Best, "0.00"))
-        LocMessage(CLoc).Latitude = tsingle
-        LocMessage(CLoc).LatMSD = LatMSD(tsingle * 2 + 160).Best
+        flxMessage.set_TextMatrix(CLoc + 1, 11, Format(LatMSD(bestLatitude * 2 + 160).Best, "0.00"))
+        LocMessage(CLoc).Latitude = bestLatitude
+        LocMessage(CLoc).LatMSD = LatMSD(bestLatitude * 2 + 160).Best
         ' The longitude is taken from LatLon at the same index as the chosen latitude.
-        LocMessage(CLoc).Longitude = LatLon(tsingle * 2 + 160).Best
+        LocMessage(CLoc).Longitude = LatLon(bestLatitude * 2 + 160).Best
 
         If LocMessage(CLoc).Longitude < 0 Then
             tstring = Format(-LocMessage(CLoc).Longitude, "##0.00") & "W"
@@ -281,11 +281,11 @@ Partial Friend Class frmGPE
         LocMessage(CLoc).LatUncertainty = LocMessage(CLoc).LatMSD * (LocMessage(CLoc).LatNorth - LocMessage(CLoc).LatSouth) 'Integrated dist between MSpoint curve and 1 (2^2); remember LatMSD is Distance^2
         flxMessage.set_TextMatrix(CLoc + 1, 12, Format(LocMessage(CLoc).LatUncertainty, "0")) 'Integrated dist between MSpoint curve and 1 (2^2)
 
-        LocMessage(CLoc).LatLLCount = LatNs(tsingle * 2 + 160).Best
+        LocMessage(CLoc).LatLLCount = LatNs(bestLatitude * 2 + 160).Best
         ' Offsets are copied to cloud cover only when their magnitude is below 32760.1. Otherwise
         ' the cloud cover keeps its previous value.
-        If System.Math.Abs(LatOffsets(tsingle * 2 + 160).Dawn) < 32760.1 Then LocMessage(CLoc).Dawn.CloudCover = LatOffsets(tsingle * 2 + 160).Dawn Else LatOffsets(tsingle * 2 + 160).Dawn = 0
-        If System.Math.Abs(LatOffsets(tsingle * 2 + 160).Dusk) < 32760.1 Then LocMessage(CLoc).Dusk.CloudCover = LatOffsets(tsingle * 2 + 160).Dusk Else LatOffsets(tsingle * 2 + 160).Dusk = 0
+        If System.Math.Abs(LatOffsets(bestLatitude * 2 + 160).Dawn) < 32760.1 Then LocMessage(CLoc).Dawn.CloudCover = LatOffsets(bestLatitude * 2 + 160).Dawn Else LatOffsets(bestLatitude * 2 + 160).Dawn = 0
+        If System.Math.Abs(LatOffsets(bestLatitude * 2 + 160).Dusk) < 32760.1 Then LocMessage(CLoc).Dusk.CloudCover = LatOffsets(bestLatitude * 2 + 160).Dusk Else LatOffsets(bestLatitude * 2 + 160).Dusk = 0
 
         LocMessage(CLoc).LatOffset = 0
         LocMessage(CLoc).LatProcessed = True
@@ -298,11 +298,11 @@ Partial Friend Class frmGPE
 
     Public Sub FindGraphLimits()
         Dim i As Short
-        Dim ttime As Date
-        Dim t2time As Date
+        Dim startTime As Date
+        Dim endTime As Date
 
-        Dim lexists As Boolean
-        Dim rexists As Boolean
+        Dim latExists As Boolean
+        Dim lonExists As Boolean
 
         Dim min_longitude As Single
         Dim max_longitude As Single
@@ -317,13 +317,13 @@ Partial Friend Class frmGPE
         min_longitude = 360
         max_longitude = -360
 
-        lexists = False
-        rexists = False
+        latExists = False
+        lonExists = False
 
 
         ' The time range only widens from StartDate and the pop-up time; messages never shrink it.
-        ttime = LocHeader.StartDate
-        t2time = LocHeader.Popup.TimeDate
+        startTime = LocHeader.StartDate
+        endTime = LocHeader.Popup.TimeDate
 
         For i = 0 To LocHeader.Nloc - 1
 
@@ -335,17 +335,17 @@ Partial Friend Class frmGPE
                 ' Argos, deployment and pop-up points are used without padding.
                 If min_longitude > LocMessage(i).Longitude - 0.5 Then min_longitude = LocMessage(i).Longitude - 0.5
                 If max_longitude < LocMessage(i).Longitude + 0.5 Then max_longitude = LocMessage(i).Longitude + 0.5
-                rexists = True
+                lonExists = True
                 If LocMessage(i).LatProcessed Then
                     If min_latitude > LocMessage(i).Latitude - 2 Then min_latitude = LocMessage(i).Latitude - 2
                     If max_latitude < LocMessage(i).Latitude + 2 Then max_latitude = LocMessage(i).Latitude + 2
-                    lexists = True
+                    latExists = True
                 End If
-                If ttime > LocMessage(i).MidSomething Then
-                    ttime = LocMessage(i).MidSomething
+                If startTime > LocMessage(i).MidSomething Then
+                    startTime = LocMessage(i).MidSomething
                 End If
-                If t2time < LocMessage(i).MidSomething Then
-                    t2time = LocMessage(i).MidSomething
+                If endTime < LocMessage(i).MidSomething Then
+                    endTime = LocMessage(i).MidSomething
                 End If
             End If
 
@@ -378,7 +378,7 @@ Partial Friend Class frmGPE
         If min_latitude = 100 Then
             min_latitude = -90
             max_latitude = 90
-        ElseIf Not lexists Then
+        ElseIf Not latExists Then
             min_latitude = min_latitude - 30
             If min_latitude < -90 Then min_latitude = -90
             max_latitude = max_latitude + 30
@@ -394,7 +394,7 @@ Partial Friend Class frmGPE
                 min_longitude = -180
                 max_longitude = 180
             End If
-        ElseIf Not rexists Then
+        ElseIf Not lonExists Then
             min_longitude = min_longitude - 30
             If LocHeader.Use360long And min_longitude < 0 Then
                 min_longitude = 0
@@ -412,7 +412,7 @@ Partial Friend Class frmGPE
         ' A failure in any location-form call is ignored, and the remaining calls still run.
         On Error Resume Next
         frmLocation.Show()
-        frmLocation.DateLimits(ttime, t2time)
+        frmLocation.DateLimits(startTime, endTime)
         frmLocation.LatLimits(min_latitude, max_latitude)
         frmLocation.LongLimits(min_longitude, max_longitude)
         frmLocation.RescaleAxes()
