@@ -6,7 +6,7 @@ Imports System.Xml
 Partial Friend Class frmGPE
     Inherits System.Windows.Forms.Form
 
-    Private k As String
+    Private AcceptMode As String
 
 	Private Sub pctPlot_MouseUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles pctPlot.MouseUp
 
@@ -75,10 +75,10 @@ Partial Friend Class frmGPE
     Public Sub AcceptReject()
 
         Dim I As Short
-        k = tsAccept.Tag
+        AcceptMode = tsAccept.Tag
         ' The grid is hidden while row heights change and shown again before cmdRedo is clicked.
         Me.flxMessage.Visible = False
-        Select Case k
+        Select Case AcceptMode
             Case "Accept"
                 For I = 0 To LocHeader.Nloc - 1
                     ' Grid row I+1 holds message I. A height of 0 hides the row and -1 restores

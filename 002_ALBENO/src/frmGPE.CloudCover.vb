@@ -88,7 +88,7 @@ Partial Friend Class frmGPE
                         ' worse or failed fit ends the search.
                         If CC < CalcBestCC Then
                             CalcBestCC = CC
-                            .Dusk.CloudCover += CShort(1)
+                            .Dusk.CloudCover += 1S
                         Else
                             Exit Do
                         End If
@@ -134,7 +134,7 @@ Partial Friend Class frmGPE
                         If Err.Number = 0 Then
                             If CC < CalcBestCC Then
                                 CalcBestCC = CC
-                                .Dawn.CloudCover += CShort(1)
+                                .Dawn.CloudCover += 1S
                             Else
                                 Exit Do
                             End If

@@ -249,7 +249,7 @@ maskcontinue:
                 Case 1 'Logistic
                     TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) / (1 + Math.Exp((ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
                 Case 2 'ArcTan
-                    TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979)
+                    TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI)
             End Select
             ' The start lies before the dusk samples, so the dusk cloud cover applies to the first
             ' point.
@@ -302,14 +302,14 @@ maskcontinue:
                             Else
                                 savpen.Width = 1
                             End If
-                            TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979) - LocMessage(CLoc).Dusk.CloudCover - LocMessage(CLoc).LatOffset
+                            TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI) - LocMessage(CLoc).Dusk.CloudCover - LocMessage(CLoc).LatOffset
                         Else
                             If ZenithSpot >= LocHeader.minZ And ZenithSpot <= LocHeader.maxZ Or PrevZenith >= LocHeader.minZ And PrevZenith <= LocHeader.maxZ Then
                                 savpen.Width = 2
                             Else
                                 savpen.Width = 1
                             End If
-                            TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979) - LocMessage(CLoc).Dawn.CloudCover - LocMessage(CLoc).LatOffset
+                            TempZenith = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(ZenithSpot - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI) - LocMessage(CLoc).Dawn.CloudCover - LocMessage(CLoc).LatOffset
                         End If
                 End Select
 
@@ -321,16 +321,16 @@ maskcontinue:
 
             'get the MSD plot
             gMSDPlot.Clear()
-            ' Bins with Best of 9999 or more reset intsav, so the curve breaks there instead of
+            ' Bins with Best of 9999 or more reset inRange, so the curve breaks there instead of
             ' joining across the gap.
-            Dim intsav As Short = 0 'used as flag to see if in valid latitude range
+            Dim inRange As Short = 0 'used as flag to see if in valid latitude range
             ' 321 half-degree bins, latitude = Interval / 2 - 80: bin 0 is -80, 160 is 0, 320 is
             ' 80.
             For Interval = 0 To 320
                 If LatMSD(Interval).Best < 9999 Then
-                    If intsav = 0 Then
+                    If inRange = 0 Then
                         gMSDPlot.gSet(Interval / 2 - 80, LatMSD(Interval).Best)
-                        intsav = 1
+                        inRange = 1
                     ElseIf LatNs(Interval).Best > 0 Then
                         savpen.Color = Color.Green
                         savpen.Width = 2
@@ -342,7 +342,7 @@ maskcontinue:
                         gMSDPlot.Line(Interval / 2 - 80, LatMSD(Interval).Best, savpen)
                     End If
                 Else
-                    intsav = 0
+                    inRange = 0
                 End If
             Next Interval
             ' Vertical marker at the estimated latitude, full height.

@@ -23,31 +23,32 @@ Partial Friend Class frmGPE
 
         Dim LatMSD(LocHeader.Nloc) As Single
         ' Both arrays have Nloc + 1 slots, so there is always room for every message before they
-        ' are trimmed to the gn entries actually used.
+        ' are trimmed to the nInPlay entries actually used.
         Dim LatU(LocHeader.Nloc) As Single
         Dim I As Short
-        Dim gn As Short
+        Dim nInPlay As Short
 
         If StoredLimits Then GoTo ApplyLimits
-        gn = 0
+        nInPlay = 0
         For I = 0 To LocHeader.Nloc - 1
             ' Messages already rejected, or whose LatMSD is 9999 or more, do not count towards the
             ' percentiles.
             If Not LocMessage(I).Rejected And LocMessage(I).LatMSD < 9999 Then
-                LatMSD(gn) = LocMessage(I).LatMSD
-                LatU(gn) = LocMessage(I).LatUncertainty
-                gn = gn + 1
+                LatMSD(nInPlay) = LocMessage(I).LatMSD
+                LatU(nInPlay) = LocMessage(I).LatUncertainty
+                nInPlay = nInPlay + 1
             End If
         Next I
-        ReDim Preserve LatMSD(gn - 1)
-        ReDim Preserve LatU(gn - 1)
+        ReDim Preserve LatMSD(nInPlay - 1)
+        ReDim Preserve LatU(nInPlay - 1)
         Array.Sort(LatMSD)
-        ' gn * 0.9 is rounded to an integer index with banker's rounding, e.g. gn = 20 gives index
-        ' 18 and gn = 15 gives 13.5, which rounds to 14; with fewer than 5 values it is the last one.
+        ' nInPlay * 0.9 is rounded to an integer index with banker's rounding, e.g. nInPlay = 20
+        ' gives index 18 and nInPlay = 15 gives 13.5, which rounds to 14; with fewer than 5 values
+        ' it is the last one.
         ' With no value at all the limits stay as they are.
-        If gn > 0 Then LocHeader.Filter.MaxLatMSD = LatMSD(Math.Min(CInt(gn * 0.9), gn - 1))
+        If nInPlay > 0 Then LocHeader.Filter.MaxLatMSD = LatMSD(Math.Min(CInt(nInPlay * 0.9), nInPlay - 1))
         Array.Sort(LatU)
-        If gn > 0 Then LocHeader.Filter.MaxLatU = LatU(Math.Min(CInt(gn * 0.9), gn - 1))
+        If nInPlay > 0 Then LocHeader.Filter.MaxLatU = LatU(Math.Min(CInt(nInPlay * 0.9), nInPlay - 1))
         Erase LatMSD
         Erase LatU
 
@@ -276,7 +277,7 @@ ApplyLimits:
 
     Private Sub frmGPE_Activated(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Activated
         Dim LicenseString, p As String
-        Dim Operand As Boolean
+        Dim ShiftHeld As Boolean
 
         On Error GoTo Failure
 
@@ -347,16 +348,16 @@ ApplyLimits:
         End If
 
         If Not Quiet Then
-            ' Operand, read from the Shift key state at activation, shows the save and export
+            ' ShiftHeld, read from the Shift key state at activation, shows the save and export
             ' menus even when invoked by DAP.
-            Operand = (GetKeyState(System.Windows.Forms.Keys.ShiftKey) And &H8000) <> 0
+            ShiftHeld = (GetKeyState(System.Windows.Forms.Keys.ShiftKey) And &H8000) <> 0
             mnuLoadDAP.Visible = Not InvokedByDAP
             mnuLoadDAPretriever.Visible = Not InvokedByDAP And RetrieverProject <> ""
             mnuFileLoad.Visible = Not InvokedByDAP
-            mnuFileSave.Visible = Operand Or Not InvokedByDAP
-            mnuFileSaveAs.Visible = Operand Or Not InvokedByDAP
-            mnuFileSaveCopyAs.Visible = Operand
-            mnuFileExport.Visible = Operand Or Not InvokedByDAP
+            mnuFileSave.Visible = ShiftHeld Or Not InvokedByDAP
+            mnuFileSaveAs.Visible = ShiftHeld Or Not InvokedByDAP
+            mnuFileSaveCopyAs.Visible = ShiftHeld
+            mnuFileExport.Visible = ShiftHeld Or Not InvokedByDAP
             mnuExportKML.Visible = FindApplication("kml") <> ""
             If FindApplication("rdata") <> "" Then mnuExportTrackit.Text = "Trackit Interface"
             If InvokedByDAP Then

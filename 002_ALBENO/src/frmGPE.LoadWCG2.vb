@@ -25,7 +25,7 @@ Partial Friend Class frmGPE
 
     Private Sub FileLoadWCG2(ByRef index As Short)
 
-        Dim inputSring As String
+        Dim inputFileName As String
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
@@ -36,7 +36,7 @@ Partial Friend Class frmGPE
         Dim versionheaderlength As Integer
         Dim V3Format As Boolean
         Dim V3Loc As VxLocFormat
-        Dim emmodel As Boolean
+        Dim V4Found As Boolean
         fsDat = Nothing
         lblTermsOfUse.Visible = False
         If InputFileTitle <> "" Then
@@ -77,8 +77,8 @@ Partial Friend Class frmGPE
                 wcgFile = New IO.FileInfo(DroppedFile).Name
                 InputFileTitle = Microsoft.VisualBasic.Left(wcgFile, wcgFile.LastIndexOf("."))
             Else
-                inputSring = New IO.FileInfo(DroppedFile).Name
-                InputFileTitle = Microsoft.VisualBasic.Left(inputSring, inputSring.LastIndexOf("."))
+                inputFileName = New IO.FileInfo(DroppedFile).Name
+                InputFileTitle = Microsoft.VisualBasic.Left(inputFileName, inputFileName.LastIndexOf("."))
             End If
             InputFile = DroppedFile
         End If
@@ -146,14 +146,14 @@ Partial Friend Class frmGPE
             Version3Header(10) = 116
             versionheaderlength = Version3Header.Length - 1
             For j = 0 To fbytes.Length - versionheaderlength - 1
-                emmodel = True
+                V4Found = True
                 For k = 0 To versionheaderlength
                     If Version3Header(k) <> fbytes(j + k) Then
-                        emmodel = False
+                        V4Found = False
                         Exit For
                     End If
                 Next k
-                If emmodel Then
+                If V4Found Then
                     fbytes(j + 1) = 120
                 End If
             Next j

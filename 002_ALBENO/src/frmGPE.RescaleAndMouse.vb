@@ -17,9 +17,9 @@ Partial Friend Class frmGPE
     ''' </summary>
     Sub mnuReScale_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuReScale.Click
         Dim il As Short
-        Dim htest As integerDawnDusk
+        Dim peakLL As integerDawnDusk
         Dim il2 As Short
-        Dim step_Renamed As singleDawnDusk
+        Dim scaleFactor As singleDawnDusk
         If mnuReScale.Checked Then
             'need to rescale all data to current scale
             With flxMessage
@@ -85,31 +85,31 @@ Partial Friend Class frmGPE
                     If il <> LatCal.entries(0).Index And il <> LatCal.entries(1).Index And il _
                     <> LatCal.entries(2).Index And il <> LatCal.entries(3).Index Then
                         'fix all that were not used in calibration
-                        htest.Dawn = 0
-                        htest.Dusk = 0
+                        peakLL.Dawn = 0
+                        peakLL.Dusk = 0
                         For il2 = 0 To LocHeader.nLL - 1
-                            If LocMessage(il).Dusk.LL(il2) > htest.Dusk Then htest.Dusk = LocMessage(il).Dusk.LL(il2)
-                            If LocMessage(il).Dawn.LL(il2) > htest.Dawn Then htest.Dawn = LocMessage(il).Dawn.LL(il2)
+                            If LocMessage(il).Dusk.LL(il2) > peakLL.Dusk Then peakLL.Dusk = LocMessage(il).Dusk.LL(il2)
+                            If LocMessage(il).Dawn.LL(il2) > peakLL.Dawn Then peakLL.Dawn = LocMessage(il).Dawn.LL(il2)
                         Next
                         ' A side with no positive reading keeps factor 1, which avoids dividing by
                         ' zero. Worked: with TargetLL 200 and a dusk peak of 50, the step is 4,
                         ' reading 30 becomes 120, and LLscale is multiplied by 4.
-                        If htest.Dusk > 0 Then
-                            step_Renamed.Dusk = LocHeader.TargetLL / htest.Dusk
+                        If peakLL.Dusk > 0 Then
+                            scaleFactor.Dusk = LocHeader.TargetLL / peakLL.Dusk
                         Else
-                            step_Renamed.Dusk = 1
+                            scaleFactor.Dusk = 1
                         End If
-                        LocMessage(il).Dusk.LLscale = step_Renamed.Dusk * LocMessage(il).Dusk.LLscale
-                        If htest.Dawn > 0 Then
-                            step_Renamed.Dawn = LocHeader.TargetLL / htest.Dawn
+                        LocMessage(il).Dusk.LLscale = scaleFactor.Dusk * LocMessage(il).Dusk.LLscale
+                        If peakLL.Dawn > 0 Then
+                            scaleFactor.Dawn = LocHeader.TargetLL / peakLL.Dawn
                         Else
-                            step_Renamed.Dawn = 1
+                            scaleFactor.Dawn = 1
                         End If
-                        LocMessage(il).Dawn.LLscale = step_Renamed.Dawn * LocMessage(il).Dawn.LLscale
+                        LocMessage(il).Dawn.LLscale = scaleFactor.Dawn * LocMessage(il).Dawn.LLscale
                         For il2 = 0 To LocHeader.nLL - 1
                             ' The factor is positive, so erased (negative) readings stay erased.
-                            LocMessage(il).Dusk.LL(il2) = CShort(step_Renamed.Dusk * LocMessage(il).Dusk.LL(il2))
-                            LocMessage(il).Dawn.LL(il2) = CShort(step_Renamed.Dawn * LocMessage(il).Dawn.LL(il2))
+                            LocMessage(il).Dusk.LL(il2) = CShort(scaleFactor.Dusk * LocMessage(il).Dusk.LL(il2))
+                            LocMessage(il).Dawn.LL(il2) = CShort(scaleFactor.Dawn * LocMessage(il).Dawn.LL(il2))
                         Next
                         .set_TextMatrix(il + 1, 8, Format(LocMessage(il).Dusk.LLscale, "0.00") & " | " & Format(LocMessage(il).Dawn.LLscale, "0.00"))
                         For il2 = 0 To LocHeader.nLL - 1
@@ -139,17 +139,17 @@ Partial Friend Class frmGPE
 	Sub mnuReTime_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuReTime.Click
 		Dim il As Short
 		Dim il2 As Short
-		Dim hstep As Single
-		hstep = CSng(Val(InputBox("Enter Number of Hours to add to add records", "Time Adjustment", CStr(0))))
+		Dim hoursToAdd As Single
+		hoursToAdd = CSng(Val(InputBox("Enter Number of Hours to add to add records", "Time Adjustment", CStr(0))))
 		' Val returns 0 for cancel, empty or non-numeric input, so these leave the data untouched.
-		If hstep = 0 Then Exit Sub
+		If hoursToAdd = 0 Then Exit Sub
 		For il = 0 To LocHeader.Nloc - 1
 			For il2 = 0 To LocHeader.nLL - 1
 				' OADate counts days, so hours are divided by 24; 3 hours adds 0.125.
-				LocMessage(il).Dusk.TimeDate(il2) = System.DateTime.FromOADate(LocMessage(il).Dusk.TimeDate(il2).ToOADate + hstep / 24)
-				LocMessage(il).Dawn.TimeDate(il2) = System.DateTime.FromOADate(LocMessage(il).Dawn.TimeDate(il2).ToOADate + hstep / 24)
+				LocMessage(il).Dusk.TimeDate(il2) = System.DateTime.FromOADate(LocMessage(il).Dusk.TimeDate(il2).ToOADate + hoursToAdd / 24)
+				LocMessage(il).Dawn.TimeDate(il2) = System.DateTime.FromOADate(LocMessage(il).Dawn.TimeDate(il2).ToOADate + hoursToAdd / 24)
 			Next
-			LocMessage(il).MidSomething = System.DateTime.FromOADate(LocMessage(il).MidSomething.ToOADate + hstep / 24)
+			LocMessage(il).MidSomething = System.DateTime.FromOADate(LocMessage(il).MidSomething.ToOADate + hoursToAdd / 24)
 			LocMessage(il).Longitude = CalcLong(LocMessage(il).MidSomething)
 			' EnterMessage is called with the grid's current row set to this record's row.
 			flxMessage.Row = il + 1
@@ -246,12 +246,12 @@ Partial Friend Class frmGPE
             LocMessage(CLoc).Longitude = LatLon(CInt(hlat * 2 + 160)).Best
             ' Negative longitude shows as W. With Use360long, a positive value gets no suffix.
             If LocMessage(CLoc).Longitude < 0 Then
-                hstring = CStr(Format(-LocMessage(CLoc).Longitude, "##0.00")) & "W"
+                hstring = Format(-LocMessage(CLoc).Longitude, "##0.00") & "W"
             Else
                 If LocHeader.Use360long Then
-                    hstring = CStr(Format(LocMessage(CLoc).Longitude, "##0.00"))
+                    hstring = Format(LocMessage(CLoc).Longitude, "##0.00")
                 Else
-                    hstring = CStr(Format(LocMessage(CLoc).Longitude, "##0.00")) & "E"
+                    hstring = Format(LocMessage(CLoc).Longitude, "##0.00") & "E"
                 End If
             End If
             flxMessage.set_TextMatrix(CLoc + 1, 4, hstring)
@@ -280,7 +280,7 @@ Partial Friend Class frmGPE
         Dim il As Short
         Dim hlat As Single
         Dim hlong As Single
-        Dim Mouse_y As Single
+        Dim previousLatitude As Single
         Dim MSD As Single
         If pctMSDPlot.Tag = "L" Then
             pctMSDPlot.Tag = ""
@@ -288,15 +288,14 @@ Partial Friend Class frmGPE
             Call Redraw(False, False, 0)
             Exit Sub
         End If
-        ' Mouse_y holds the latitude from before the click, not a y coordinate. The search
-        ' continues only if, after mnuLatLong1_Click, the latitude equals that value; otherwise
-        ' that handler's result stands.
-        Mouse_y = LocMessage(CLoc).Latitude
+        ' The search continues only if, after mnuLatLong1_Click, the latitude equals its value
+        ' from before the click; otherwise that handler's result stands.
+        previousLatitude = LocMessage(CLoc).Latitude
         LocMessage(CLoc).Latitude = x
         Call Longitude1()
         hlong = LocMessage(CLoc).Longitude
         mnuLatLong1_Click(mnuLatLong1, New System.EventArgs())
-        If Mouse_y <> LocMessage(CLoc).Latitude Then Exit Sub
+        If previousLatitude <> LocMessage(CLoc).Latitude Then Exit Sub
         ' Restores the longitude Longitude1 computed for the clicked latitude.
         LocMessage(CLoc).Longitude = hlong
         ' Walks upward from CShort(x*2), which rounds rather than floors, while MSD does not rise

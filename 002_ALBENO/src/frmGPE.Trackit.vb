@@ -16,7 +16,7 @@ Partial Friend Class frmGPE
 		Dim dirname As String
 		Dim TrackData() As modStructures.trackit
 		Dim Datum As modStructures.trackit
-		Dim w As Single
+		Dim lon360 As Single
 	
 		LocCount = 0
 		' This first pass counts every positive reading, giving an upper bound for the array,
@@ -250,9 +250,9 @@ Partial Friend Class frmGPE
 		' used as the starting fix.
 		If td.ToOADate <> 0 Then
 			'td contains date if deployed information was provided
-			w = LocHeader.Deploy.Lon
-			If w < 0 Then w = 360 + w
-			Print(2, CStr(w) & "," & CStr(LocHeader.Deploy.Lat) & ",")
+			lon360 = LocHeader.Deploy.Lon
+			If lon360 < 0 Then lon360 = 360 + lon360
+			Print(2, CStr(lon360) & "," & CStr(LocHeader.Deploy.Lat) & ",")
 			Print(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "),")
 		Else
 			For i = 0 To LocHeader.Nloc - 1
@@ -261,17 +261,17 @@ Partial Friend Class frmGPE
 			td = LocMessage(i).MidSomething
 			' A message that is not flagged Midnight has its time moved 12 hours.
 			If Not LocMessage(i).Midnight Then td = td.AddHours(12)
-			w = LocMessage(i).Longitude
-			If w < 0 Then w = 360 + w
-			Print(2, CStr(w) & "," & CStr(LocMessage(i).Latitude) & ",")
+			lon360 = LocMessage(i).Longitude
+			If lon360 < 0 Then lon360 = 360 + lon360
+			Print(2, CStr(lon360) & "," & CStr(LocMessage(i).Latitude) & ",")
 			Print(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "),")
 		End If
 		Print(2, "fix.last=c(")
 		td = LocHeader.EndDate
 		If td.ToOADate <> 0 Then
-			w = LocHeader.Popup.Lon
-			If w < 0 Then w = 360 + w
-			Print(2, CStr(w) & "," & CStr(LocHeader.Popup.Lat) & ",")
+			lon360 = LocHeader.Popup.Lon
+			If lon360 < 0 Then lon360 = 360 + lon360
+			Print(2, CStr(lon360) & "," & CStr(LocHeader.Popup.Lat) & ",")
 			PrintLine(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "), scan=F)")
 		Else
 			' The last accepted message is found by searching backwards and used as the end fix
@@ -281,9 +281,9 @@ Partial Friend Class frmGPE
 			Next 
 			td = LocMessage(i).MidSomething
 			If Not LocMessage(i).Midnight Then td = td.AddHours(12)
-			w = LocMessage(i).Longitude
-			If w < 0 Then w = 360 + w
-			Print(2, CStr(w) & "," & CStr(LocMessage(i).Latitude) & ",")
+			lon360 = LocMessage(i).Longitude
+			If lon360 < 0 Then lon360 = 360 + lon360
+			Print(2, CStr(lon360) & "," & CStr(LocMessage(i).Latitude) & ",")
 			PrintLine(2, CStr(Year(td)) & "," & CStr(Month(td)) & "," & CStr(DateAndTime.Day(td)) & "," & CStr(Hour(td)) & "," & CStr(Minute(td)) & "," & CStr(Second(td)) & "), scan=F)")
 		End If
 		PrintLine(2, "#fit <- trackit(prep.track, D.i=400, ss2.ph=-1, ss3.ph=-1, D.ph=2)")

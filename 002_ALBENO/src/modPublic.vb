@@ -420,10 +420,10 @@ recalcDelay:
       Dim yr As Short 'year
       Dim mon As Short 'month
       Dim T, M, L, eps, Alpha As Double
-      Dim tlong As Single
-      Dim relativePI As Double
+      Dim equationOfTime As Single
+      Dim degToRad As Double
 
-      relativePI = Math.PI / 180
+      degToRad = Math.PI / 180
 
       ' Months are counted from March, so the leap day falls at the end of the counted year.
       If Month(Midnight) > 2 Then
@@ -440,14 +440,14 @@ recalcDelay:
       ' M is the sun's mean anomaly, eps the equation of centre, L the mean longitude and Alpha
       ' the reduction to the equator, all in degrees.
       M = 357.528 + 35999.05 * T
-      eps = 1.915 * Math.Sin(relativePI * M) + 0.02 * Math.Sin(relativePI * (M * 2))
+      eps = 1.915 * Math.Sin(degToRad * M) + 0.02 * Math.Sin(degToRad * (M * 2))
       L = 280.46 + eps + 36000.77 * T
-      Alpha = 2.466 * Math.Sin(relativePI * (2 * L)) - 0.053 * Math.Sin(relativePI * (4 * L))
-      tlong = (Alpha - eps) * 4 '   'this is the time difference from true solar noon in minutes
+      Alpha = 2.466 * Math.Sin(degToRad * (2 * L)) - 0.053 * Math.Sin(degToRad * (4 * L))
+      equationOfTime = (Alpha - eps) * 4 '   'this is the time difference from true solar noon in minutes
       ' The time of day becomes longitude at 360 degrees per day, less the equation of time at 4
       ' minutes per degree. For example, 06:00 gives 270, which wraps to -90 before the
       ' correction.
-      CalcLong = CSng(360 - (Midnight.ToOADate - Int(Midnight.ToOADate)) * 360 - tlong / 4)
+      CalcLong = CSng(360 - (Midnight.ToOADate - Int(Midnight.ToOADate)) * 360 - equationOfTime / 4)
       ' The result lies in (-180, 180], or in [0, 360) when Use360long is set.
       While CalcLong > 180
          CalcLong = CalcLong - 360
@@ -742,7 +742,7 @@ FitDDFail:
       Dim i, n As Short
       Dim Depth As Short
       Dim TestTime As Date
-      Dim odusk As Double
+      Dim duskRate As Double
       Dim current As integerDawnDusk
       Dim darkOffset As Integer
       Dim duskLL As Long
@@ -806,12 +806,12 @@ FitDDFail:
                tDusk = LocMessage(CLoc).Dusk.TimeDate(i).ToOADate
                duskLL = bestDusk.DayLL * (1 - Math.Exp((tDusk - bestDusk.Time.ToOADate) * bestDusk.Slope))
                ' This is the time derivative of the fitted dusk curve at tDusk, in LL per day.
-               odusk = -bestDusk.DayLL * bestDusk.Slope * Math.Exp((tDusk - bestDusk.Time.ToOADate) * bestDusk.Slope)
+               duskRate = -bestDusk.DayLL * bestDusk.Slope * Math.Exp((tDusk - bestDusk.Time.ToOADate) * bestDusk.Slope)
                ' This finds the dawn time at which the fitted dawn curve changes at the same rate
                ' as dusk does at tDusk, with the opposite sign. The midpoint of such a pair is
                ' taken as local midnight. A non-positive ratio makes the Log NaN, and the range
                ' test below then drops the point.
-               tDawn = Math.Log(odusk / (bestDawn.Slope * bestDawn.DayLL)) / bestDawn.Slope + bestDawn.Time.ToOADate
+               tDawn = Math.Log(duskRate / (bestDawn.Slope * bestDawn.DayLL)) / bestDawn.Slope + bestDawn.Time.ToOADate
                If tDawn > LocMessage(CLoc).Dawn.TimeDate(0).ToOADate And tDawn <= LocMessage(CLoc).Dawn.TimeDate(LocHeader.nLL - 1).ToOADate Then
                   TestTime = Date.FromOADate((tDusk + tDawn) / 2)
                   dawnLL = bestDawn.DayLL * (1 - Math.Exp((tDawn - bestDawn.Time.ToOADate) * bestDawn.Slope))
