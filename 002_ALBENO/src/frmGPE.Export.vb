@@ -17,7 +17,7 @@ Partial Friend Class frmGPE
 	Public Sub mnuFileExport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFileExport.Click
 		On Error GoTo Err_Renamed
 		Dim i As Short
-		Dim DawnDusk As Date
+		Dim LocDate As Date
 		Dim TagString As String
         Dim m As Short
         Dim CDSave As SaveFileDialog
@@ -169,10 +169,10 @@ Partial Friend Class frmGPE
 					Print(2, CStr(.Record) & "," & TagString)
 					' Midnight records take every per-event field from Dusk, the others from Dawn.
 					' The others are shown 12 hours later, e.g. 00:00:00 becomes 12:00:00.
-					DawnDusk = .MidSomething
-					If Not .Midnight Then DawnDusk = DawnDusk.AddHours(12)
-					Print(2, Format(DawnDusk, "dd-MMM-yyyy") & ",")
-					Print(2, Format(DawnDusk, "HH:mm:ss") & ",")
+					LocDate = .MidSomething
+					If Not .Midnight Then LocDate = LocDate.AddHours(12)
+					Print(2, Format(LocDate, "dd-MMM-yyyy") & ",")
+					Print(2, Format(LocDate, "HH:mm:ss") & ",")
 					Print(2, CStr(.Longitude) & ",")
 					Print(2, CStr(.LonSD) & ",")
 					Print(2, CStr(.Latitude) & ",")
