@@ -201,7 +201,7 @@ namespace SyneNia.UKFSSTDriver
                         // Longitudes are moved into the 0 to 360 range, so -10 becomes 350. This
                         // runs after the date step, so a row with a bad longitude also loses its
                         // date in the catch below.
-                        double longitude = (double)Convert.ToDouble(dr[COL_LONGITUDE]);
+                        double longitude = Convert.ToDouble(dr[COL_LONGITUDE]);
                         if (longitude < 0)
                         {
                             dr[COL_LONGITUDE] = longitude + 360;
@@ -352,7 +352,7 @@ namespace SyneNia.UKFSSTDriver
                         row["Day"] = dt1.Day;
                         row[COL_COMPOSITE_DATE] = dt1;
                         row[COL_LATITUDE] = dr[COL_LATITUDE];
-                        double longitude = (double)Convert.ToDouble(dr[COL_LONGITUDE]);
+                        double longitude = Convert.ToDouble(dr[COL_LONGITUDE]);
                         if (longitude < 0)
                         {
                             row[COL_LONGITUDE] = longitude + 360;

@@ -1043,7 +1043,7 @@ namespace SyneNia.UKFSSTDriver {
 
                         // Cells holding the fill value are compared as raw shorts, before scaling,
                         // and skipped. Only cells with data produce a line.
-                        if ((short)((short[,,])wholeShortsArr)[0, i, j] != fillValue) {
+                        if (((short[,,])wholeShortsArr)[0, i, j] != fillValue) {
                             linesCount++;
 
                             sw.Write(latArr[i].ToString("###.###", CultureInfo.InvariantCulture));
