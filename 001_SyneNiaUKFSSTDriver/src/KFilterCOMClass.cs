@@ -226,18 +226,14 @@ namespace SyneNia.UKFSSTDriver
 
             // Button2 is made the default button, so pressing Enter chooses the second button, for
             // example No in a YesNo box.
-            System.Windows.Forms.DialogResult ret = MessageBox.Show(null, message, caption, boxButtons, icon, MessageBoxDefaultButton.Button2);
-
-            return ret;
+            return MessageBox.Show(null, message, caption, boxButtons, icon, MessageBoxDefaultButton.Button2);
         }
 
         public DialogResult MessageUser(string message, string caption, MessageBoxButtons boxButtons, MessageBoxIcon icon, MessageBoxDefaultButton defBtn)
         {
             log.Info("Messaging user " + message);
 
-            System.Windows.Forms.DialogResult ret = MessageBox.Show(null, message, caption, boxButtons, icon, defBtn);
-
-            return ret;
+            return MessageBox.Show(null, message, caption, boxButtons, icon, defBtn);
         }
 
 
@@ -283,8 +279,7 @@ namespace SyneNia.UKFSSTDriver
         {
             log.Info("Showing form to user.");
 
-            DialogResult result = form.ShowDialog();
-            return result;
+            return form.ShowDialog();
         }
 
         #endregion

@@ -442,8 +442,7 @@ namespace SyneNia.UKFSSTDriver
 
             try
             {
-                string ret = re.Replace(str, ",");
-                return ret;
+                return re.Replace(str, ",");
             }
             catch (Exception Ex)
             {
