@@ -117,19 +117,19 @@ namespace SyneNia.UKFSSTDriver
                 writer.Write("\n#\n# latitude errors \n# cos\tdev\tdeviation penalty weight\tspecified flag\n  ");
                 // VarFlag selects the latitude error line. 0 gives all zeros, 1 sets cos, 2 sets
                 // dev plus the derivative penalty, and 3 sets the specified flag.
-                if (param.VarFlag.Equals(0))
+                if (param.VarFlag.Equals(KFilterParam.UNIFORM))
                 {
                     writer.Write("0\t0\t0\t0");
                 }
-                else if (param.VarFlag.Equals(1))
+                else if (param.VarFlag.Equals(KFilterParam.SOLSTICE))
                 {
                     writer.Write("1\t0\t0\t0");
                 }
-                else if (param.VarFlag.Equals(3))
+                else if (param.VarFlag.Equals(KFilterParam.SPECIFIED))
                 {
                     writer.Write("0\t0\t0\t1");
                 }
-                else if (param.VarFlag.Equals(2))
+                else if (param.VarFlag.Equals(KFilterParam.DAILY))
                 {
                     writer.Write("0\t1\t");
                     writer.Write(param.DerivativePenalty.ToString("R", ci));

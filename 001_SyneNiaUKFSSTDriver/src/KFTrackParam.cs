@@ -76,7 +76,7 @@ namespace SyneNia.UKFSSTDriver
             string[] header = base.ParseParFile(fileName);
             // vscale appears in the par and std files only when VarFlag is 3. Otherwise the
             // current or default value stays.
-            if (VarFlag == 3)
+            if (VarFlag == SPECIFIED)
             {
                 vScale = GetParFileParameter(header, "vscale");    
             }
@@ -86,7 +86,7 @@ namespace SyneNia.UKFSSTDriver
         internal override string[] ParseStdFile(string fileName)
         {
             string[] header = base.ParseStdFile(fileName);
-            if (VarFlag == 3)
+            if (VarFlag == SPECIFIED)
             {
                 vScaleStdDev = GetStdFileParameter(header, "vscale");
             }

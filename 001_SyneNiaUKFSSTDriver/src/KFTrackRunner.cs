@@ -345,7 +345,7 @@ namespace SyneNia.UKFSSTDriver
                 {
                     sb.Append("0");
                 }
-                if (init.VarFlag.Equals(1))
+                if (init.VarFlag.Equals(KFilterParam.SOLSTICE))
                 {
                     sb.Append("1");
                 }
@@ -353,7 +353,7 @@ namespace SyneNia.UKFSSTDriver
                 {
                     sb.Append("0");
                 }
-                if (init.VarFlag.Equals(2))
+                if (init.VarFlag.Equals(KFilterParam.DAILY))
                 {
                     sb.Append("1");
                 }
@@ -399,14 +399,14 @@ namespace SyneNia.UKFSSTDriver
                 param.BYActive = name[4].Equals('1');
                 param.SXActive = name[5].Equals('1');
                 param.SYActive = name[6].Equals('1');
-                param.VarFlag = 3;
+                param.VarFlag = KFilterParam.SPECIFIED;
                 if (name[7].Equals('1'))
                 {
-                    param.VarFlag = 1;
+                    param.VarFlag = KFilterParam.SOLSTICE;
                 }
                 if (name[8].Equals('1'))
                 {
-                    param.VarFlag = 2;
+                    param.VarFlag = KFilterParam.DAILY;
                 }
             }
         }

@@ -150,7 +150,7 @@ namespace SyneNia.UKFSSTDriver {
 
                 sw.Write("\n#");
                 sw.Write("\n# latitude errors\n# Variance structure 0=uniform 1=solstice\n  ");
-                sw.Write(param.VarFlag == 0 ? "0" : "1");
+                sw.Write(param.VarFlag == KFilterParam.UNIFORM ? "0" : "1");
 
                 sw.Write("\n#");
                 sw.Write("\n# Positions\n# year\tmonth\tday");
