@@ -195,12 +195,12 @@ namespace SyneNia.UKFSSTDriver {
                     // the value from the Longitude column, 2 for Latitude and 3 for SST. The last
                     // field, i + 1, is the row number starting at 1. A null cell is left out, so
                     // one row can give 0 to 3 lines.
-                    object lat = dt.Rows[i]["Longitude"];
-                    if (!lat.GetType().Equals(typeof(DBNull))) {
-                        double latInt = Convert.ToDouble(lat);
+                    object cell = dt.Rows[i]["Longitude"];
+                    if (!cell.GetType().Equals(typeof(DBNull))) {
+                        double value = Convert.ToDouble(cell);
 
                         dataString.Append("\n  ");
-                        dataString.Append(latInt.ToString("R", ci));
+                        dataString.Append(value.ToString("R", ci));
                         dataString.Append("\t\t1\t\t");
                         dataString.Append(fix); // last 0 or 1 to determine if fixed location
                         dataString.Append("\t\t");
@@ -209,12 +209,12 @@ namespace SyneNia.UKFSSTDriver {
                         count++;
                     }
 
-                    lat = dt.Rows[i]["Latitude"];
-                    if (!lat.GetType().Equals(typeof(DBNull))) {
-                        double latInt = Convert.ToDouble(lat);
+                    cell = dt.Rows[i]["Latitude"];
+                    if (!cell.GetType().Equals(typeof(DBNull))) {
+                        double value = Convert.ToDouble(cell);
 
                         dataString.Append("\n  ");
-                        dataString.Append(latInt.ToString("R", ci));
+                        dataString.Append(value.ToString("R", ci));
                         dataString.Append("\t\t2\t\t");
                         dataString.Append(fix); // last 0 or 1 to determine if fixed location
                         dataString.Append("\t\t");
@@ -223,12 +223,12 @@ namespace SyneNia.UKFSSTDriver {
                         count++;
                     }
 
-                    lat = dt.Rows[i]["SST"];
-                    if (!lat.GetType().Equals(typeof(DBNull))) {
-                        double latInt = Convert.ToDouble(lat);
+                    cell = dt.Rows[i]["SST"];
+                    if (!cell.GetType().Equals(typeof(DBNull))) {
+                        double value = Convert.ToDouble(cell);
 
                         dataString.Append("\n  ");
-                        dataString.Append(latInt.ToString("R", ci));
+                        dataString.Append(value.ToString("R", ci));
                         dataString.Append("\t\t3\t\t");
                         dataString.Append(fix); // last 0 or 1 to determine if fixed location
                         dataString.Append("\t\t");
@@ -537,14 +537,14 @@ namespace SyneNia.UKFSSTDriver {
                         sfd.RestoreDirectory = true;
                         sfd.FileName = fileNameSuggestion + ".SSTZIP";
 
-                        DialogResult resultOFD = DialogResult.Cancel;
+                        DialogResult resultSFD = DialogResult.Cancel;
                         parent.Invoke(new MethodInvoker(
                                     delegate {
-                                        resultOFD =
+                                        resultSFD =
                                             sfd.ShowDialog(parent);
                                     }));
 
-                        if (resultOFD.Equals(DialogResult.OK)) {
+                        if (resultSFD.Equals(DialogResult.OK)) {
 
                             ZipFiles(outputList, sfd.FileName);
                             lastSSTfileUsed = sfd.FileName;
@@ -988,22 +988,22 @@ namespace SyneNia.UKFSSTDriver {
             // indices. When the box crosses the end of the longitude axis, lonMaxIndex is below
             // lonMinIndex, and the grid is read as two blocks that are joined.
             int[] origin = { 0, latMinIndex, lonMinIndex };
-            int[] shapeLat = { 1, latMaxIndex - latMinIndex + 1, 0 };
+            int[] shape = { 1, latMaxIndex - latMinIndex + 1, 0 };
 
             Array wholeShortsArr;
             if (lonMaxIndex >= lonMinIndex) {
-                shapeLat[2] = lonMaxIndex - lonMinIndex + 1;
-                wholeShortsArr = (short[,,])sstVar.GetData(origin, shapeLat);
+                shape[2] = lonMaxIndex - lonMinIndex + 1;
+                wholeShortsArr = (short[,,])sstVar.GetData(origin, shape);
             } else {
                 // The first block runs from lonMinIndex to the end of the longitude axis. The
                 // second block runs from index 0 to lonMaxIndex. Each latitude row is copied east
                 // of the first block in that order, so the columns line up with lonArr.
-                shapeLat[2] = lonAll.Length - lonMinIndex;
-                short[,,] wholeShortsArr1 = (short[,,])sstVar.GetData(origin, shapeLat);
+                shape[2] = lonAll.Length - lonMinIndex;
+                short[,,] wholeShortsArr1 = (short[,,])sstVar.GetData(origin, shape);
 
                 origin[2] = 0;
-                shapeLat[2] = lonMaxIndex + 1;
-                short[,,] wholeShortsArr2 = (short[,,])sstVar.GetData(origin, shapeLat);
+                shape[2] = lonMaxIndex + 1;
+                short[,,] wholeShortsArr2 = (short[,,])sstVar.GetData(origin, shape);
 
                 wholeShortsArr = new short[1, latMaxIndex - latMinIndex + 1, lonAll.Length + 1 - lonMinIndex + lonMaxIndex];
                 for (int j = 0; j < latMaxIndex - latMinIndex + 1; j++) {
