@@ -36,7 +36,7 @@ namespace SyneNia.UKFSSTDriver
             KFilterParam paramBase, string neededURL, string fileNameSuggestion)
         {
 
-            int ii = 0;
+            int step = 0;
             // A null paramBase gets the default KFTrackParam; any other must be a KFTrackParam.
             KFTrackParam param = (KFTrackParam)paramBase ?? new KFTrackParam();
 
@@ -54,7 +54,7 @@ namespace SyneNia.UKFSSTDriver
             }
 
 
-            ipr.ProgressReport("Writing file.", ii++, 1);
+            ipr.ProgressReport("Writing file.", step++, 1);
             using (StreamWriter writer = new StreamWriter(outputFile))
             {
                 // Line breaks are written as explicit "\n", not Environment.NewLine, so the file
@@ -181,17 +181,17 @@ namespace SyneNia.UKFSSTDriver
                     writer.Write("\t");
                     // A DBNull longitude or latitude leaves an empty field between the tabs.
                     // Values use four decimals, so 12.345678 becomes "12.3457".
-                    object TmpObj = row["Longitude"];
-                    if (!TmpObj.GetType().Equals(typeof(DBNull)))
+                    object cell = row["Longitude"];
+                    if (!cell.GetType().Equals(typeof(DBNull)))
                     {
-                        double d = Convert.ToDouble(TmpObj);
+                        double d = Convert.ToDouble(cell);
                         writer.Write(d.ToString("F4", ci));
                     }
                     writer.Write("\t");
-                    TmpObj = row["Latitude"];
-                    if (!TmpObj.GetType().Equals(typeof(DBNull)))
+                    cell = row["Latitude"];
+                    if (!cell.GetType().Equals(typeof(DBNull)))
                     {
-                        double d = Convert.ToDouble(TmpObj);
+                        double d = Convert.ToDouble(cell);
                         writer.Write(d.ToString("F4", ci));
                     }
                 }

@@ -206,7 +206,7 @@ namespace SyneNia.UKFSSTDriver
             // probable tables. The first index where all three values are NaN ends the table, even
             // if later rows hold values. For example, 5 nominal rows with SST values give rows 0
             // to 4 plus an all-NaN sixth row, which is removed after the loop.
-            int jj = 0;
+            int rowIndex = 0;
             double o;
             double p;
             double smooth;
@@ -219,35 +219,35 @@ namespace SyneNia.UKFSSTDriver
                 p = double.NaN;
                 smooth = double.NaN;
 
-                if (jj < ds.Tables[TABLE_NOMINAL_TRACK].Rows.Count)
+                if (rowIndex < ds.Tables[TABLE_NOMINAL_TRACK].Rows.Count)
                 {
                     // When the nominal track has no SST column, O stays DBNull and o stays NaN.
                     O = DBNull.Value;
                     if (ds.Tables[TABLE_NOMINAL_TRACK].Columns.Contains(COL_SST))
                     {
-                        O = ds.Tables[TABLE_NOMINAL_TRACK].Rows[jj][COL_SST];
+                        O = ds.Tables[TABLE_NOMINAL_TRACK].Rows[rowIndex][COL_SST];
                     }
                     if (!O.GetType().Equals(typeof(DBNull)))
                     {
                         o = Convert.ToDouble(O);
                     }
                 }
-                if (jj < ds.Tables[TABLE_PREDICTED_TRACK].Rows.Count)
+                if (rowIndex < ds.Tables[TABLE_PREDICTED_TRACK].Rows.Count)
                 {
                     if (ds.Tables[TABLE_PREDICTED_TRACK].Columns.Contains(COL_SST))
                     {
-                        P = ds.Tables[TABLE_PREDICTED_TRACK].Rows[jj][COL_SST];
+                        P = ds.Tables[TABLE_PREDICTED_TRACK].Rows[rowIndex][COL_SST];
                         if (!P.GetType().Equals(typeof(DBNull)))
                         {
                             p = Convert.ToDouble(P);
                         }
                     }
                 }
-                if (jj < ds.Tables[TABLE_MOST_PROBABLE_TRACK].Rows.Count)
+                if (rowIndex < ds.Tables[TABLE_MOST_PROBABLE_TRACK].Rows.Count)
                 {
                     if (ds.Tables[TABLE_MOST_PROBABLE_TRACK].Columns.Contains(COL_SST))
                     {
-                        Smooth = ds.Tables[TABLE_MOST_PROBABLE_TRACK].Rows[jj][COL_SST];
+                        Smooth = ds.Tables[TABLE_MOST_PROBABLE_TRACK].Rows[rowIndex][COL_SST];
                         if (!Smooth.GetType().Equals(typeof(DBNull)))
                         {
                             smooth = Convert.ToDouble(Smooth);
@@ -260,7 +260,7 @@ namespace SyneNia.UKFSSTDriver
                 row["p"] = p;
                 row["smooth"] = smooth;
                 sstTable.Rows.Add(row);
-                jj++;
+                rowIndex++;
             }
             while (!double.IsNaN(smooth) || !double.IsNaN(p) || !double.IsNaN(o));
             //While loop will always leave an extra row.
@@ -468,10 +468,10 @@ namespace SyneNia.UKFSSTDriver
                         return;
                     }
                 }
-                int ii = 0;
+                int step = 0;
 
-                // There are five progress steps in total, and ii counts them.
-                ipr.ProgressReport("Reading input file if needed.", ii++, 5);
+                // There are five progress steps in total, and step counts them.
+                ipr.ProgressReport("Reading input file if needed.", step++, 5);
                 if (!ds.Tables.Contains(TABLE_NOMINAL_TRACK))
                 {
                     if (File.Exists(inputFile))
@@ -509,7 +509,7 @@ namespace SyneNia.UKFSSTDriver
                 Directory.CreateDirectory(workingFolder);
                 Directory.SetCurrentDirectory(workingFolder);
 
-                ipr.ProgressReport("Creating DAT file.", ii++, 5);
+                ipr.ProgressReport("Creating DAT file.", step++, 5);
                 try
                 {
                     KFTrackDatFileMaker dat = new KFTrackDatFileMaker();
@@ -561,7 +561,7 @@ namespace SyneNia.UKFSSTDriver
                 kftrack.ErrorDataReceived += new DataReceivedEventHandler(ErrorDataReceived);
 
                 ipr.ProgressReport("Executing KFTrack.exe: " + Settings.Default.KFTrackExeFile,
-                    ii++, 5);
+                    step++, 5);
                 try
                 {
 
@@ -605,7 +605,7 @@ namespace SyneNia.UKFSSTDriver
                 currentLogger = null;
 
                 ipr.ProgressReport("Importing results.",
-                    ii, 5);
+                    step, 5);
                 Import(inputFile, init, out param, ds);
                 if (param != null)
                 {
