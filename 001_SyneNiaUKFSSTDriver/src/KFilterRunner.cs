@@ -521,17 +521,17 @@ namespace SyneNia.UKFSSTDriver
             // pass in which no table has a row, so the line that pass writes, all NaN, is always
             // emitted.
             int rowNum = 0;
-            bool removeGoingToNaN = true;
+            bool anyTableHadRow = true;
             int truncatePos = Int32.MaxValue;
-            while (removeGoingToNaN)
+            while (anyTableHadRow)
             {
-                removeGoingToNaN = false;
+                anyTableHadRow = false;
                 int tableNum = 0;
                 foreach (DataTable dt in dataSet.Tables)
                 {
                     if (rowNum < dt.Rows.Count)
                     {
-                        removeGoingToNaN = true;
+                        anyTableHadRow = true;
                         DataRow row = dt.Rows[rowNum];
                         int colNum = 0;
                         foreach (object obj in row.ItemArray)
