@@ -201,7 +201,7 @@ namespace SyneNia.UKFSSTDriver
                         // Longitudes are moved into the 0 to 360 range, so -10 becomes 350. This
                         // runs after the date step, so a row with a bad longitude also loses its
                         // date in the catch below.
-                        double longitude = (double)Convert.ToDouble(dr[COL_LONGITUDE]);
+                        double longitude = Convert.ToDouble(dr[COL_LONGITUDE]);
                         if (longitude < 0)
                         {
                             dr[COL_LONGITUDE] = longitude + 360;
@@ -352,7 +352,7 @@ namespace SyneNia.UKFSSTDriver
                         row["Day"] = dt1.Day;
                         row[COL_COMPOSITE_DATE] = dt1;
                         row[COL_LATITUDE] = dr[COL_LATITUDE];
-                        double longitude = (double)Convert.ToDouble(dr[COL_LONGITUDE]);
+                        double longitude = Convert.ToDouble(dr[COL_LONGITUDE]);
                         if (longitude < 0)
                         {
                             row[COL_LONGITUDE] = longitude + 360;
@@ -442,8 +442,7 @@ namespace SyneNia.UKFSSTDriver
 
             try
             {
-                string ret = re.Replace(str, ",");
-                return ret;
+                return re.Replace(str, ",");
             }
             catch (Exception Ex)
             {
@@ -522,17 +521,17 @@ namespace SyneNia.UKFSSTDriver
             // pass in which no table has a row, so the line that pass writes, all NaN, is always
             // emitted.
             int rowNum = 0;
-            bool removeGoingToNaN = true;
+            bool anyTableHadRow = true;
             int truncatePos = Int32.MaxValue;
-            while (removeGoingToNaN)
+            while (anyTableHadRow)
             {
-                removeGoingToNaN = false;
+                anyTableHadRow = false;
                 int tableNum = 0;
                 foreach (DataTable dt in dataSet.Tables)
                 {
                     if (rowNum < dt.Rows.Count)
                     {
-                        removeGoingToNaN = true;
+                        anyTableHadRow = true;
                         DataRow row = dt.Rows[rowNum];
                         int colNum = 0;
                         foreach (object obj in row.ItemArray)
