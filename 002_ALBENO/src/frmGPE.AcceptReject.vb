@@ -244,15 +244,15 @@ Partial Friend Class frmGPE
     End Sub
 
     Private Sub mnuTrackitWithoutSST_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTrackitWithoutSST.Click
-        Dim sUKFSSTSite, sMessage As String
+        Dim sTrackitSite, sMessage As String
         Dim resp As Integer
 
         ' A reply containing "kestrelpage" counts as the Trackit site being down. The second
         ' Trackit argument is True only when the check passed. Cancel returns without running
         ' Trackit.
-        sUKFSSTSite = checkUrl("http://www.soest.hawaii.edu/tag-data/trackit/install")
+        sTrackitSite = checkUrl("http://www.soest.hawaii.edu/tag-data/trackit/install")
 
-        If sUKFSSTSite.Contains("kestrelpage") Then
+        If sTrackitSite.Contains("kestrelpage") Then
             sMessage = "The site supporting Trackit is not currently functional." & vbNewLine _
             & "You will be unable to download the R package needed to run Trackit." _
             & vbNewLine _
@@ -267,11 +267,11 @@ exit_sokay:
     End Sub
 
     Private Sub mnuTrackitWithSST_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTrackitWithSST.Click
-        Dim sUKFSSTSite, sMessage As String
+        Dim sTrackitSite, sMessage As String
         Dim resp as integer
 
-        sUKFSSTSite = checkUrl("http://www.soest.hawaii.edu/tag-data/trackit/install")
-        If sUKFSSTSite.Contains("kestrelpage") Then
+        sTrackitSite = checkUrl("http://www.soest.hawaii.edu/tag-data/trackit/install")
+        If sTrackitSite.Contains("kestrelpage") Then
             sMessage = "The site supporting Trackit is not currently functional." & vbNewLine _
             & "You will be unable to download the R package needed to run Trackit." & vbNewLine _
             & "The SST data accessed by the R package are also very limited." & vbNewLine _

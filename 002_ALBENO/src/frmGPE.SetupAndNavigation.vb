@@ -226,7 +226,7 @@ Partial Friend Class frmGPE
     ''' state: positive is active, negative is deleted, zero means there is nothing to show.
     ''' </summary>
     Sub PointInfo(ByRef i As Short, ByRef isDusk As Boolean)
-        Dim zen, testZen As Single
+        Dim zen, expectedLL As Single
         Dim ll As Short
 
         With Me
@@ -237,11 +237,11 @@ Partial Friend Class frmGPE
                 ' Expected light level for this zenith: coef(3) + coef(2)·exp(−exp((zen −
                 ' coef(0))·coef(1))). With coefficients 90, 0.5, 100 and 20 and a zenith of 90,
                 ' the inner term is exp(−1) ≈ 0.368, giving about 56.8.
-                testZen = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * Exp(-Exp((zen - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
+                expectedLL = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * Exp(-Exp((zen - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
                 ll = LocMessage(CLoc).Dusk.LL(Abs(i))
             Else
                 zen = solarzenith(LocMessage(CLoc).Latitude, LocMessage(CLoc).Longitude, LocMessage(CLoc).Dawn.TimeDate(Abs(i)), False)
-                testZen = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * Exp(-Exp((zen - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
+                expectedLL = LocHeader.ZtoLLcoef(3) + LocHeader.ZtoLLcoef(2) * Exp(-Exp((zen - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)))
                 ll = LocMessage(CLoc).Dawn.LL(Abs(i))
             End If
 
@@ -273,20 +273,20 @@ Partial Friend Class frmGPE
                             Abs(LocMessage(CLoc).Dusk.LL(i)) & ". Time: " & _
                             Format(LocMessage(CLoc).Dusk.TimeDate(i), "dd-MMM HH:mm:ss") & _
                             ". Zenith: " & Format(zen, "0.##") & ", Error: " & _
-                            Format(Abs(LocMessage(CLoc).Dusk.LL(i)) - (testZen - LocMessage(CLoc).Dusk.CloudCover), "0.0")
+                            Format(Abs(LocMessage(CLoc).Dusk.LL(i)) - (expectedLL - LocMessage(CLoc).Dusk.CloudCover), "0.0")
                     Else    'Not set up for Midnight DAPs
                         If LocMessage(CLoc).Midnight Then
                             lblPoint.Text = lblPoint.Text & "Light-Level(" & i + 1 & ").  Value: " & _
                             Abs(LocMessage(CLoc).Dawn.LL(i)) & ". Time: " & _
                             Format(LocMessage(CLoc).Dawn.TimeDate(i), "dd-MMM HH:mm:ss") & _
                             ". Zenith: " & Format(zen, "0.##") & ", Error: " & _
-                            Format(Abs(LocMessage(CLoc).Dawn.LL(i)) - (testZen - LocMessage(CLoc).Dawn.CloudCover), "0.0")
+                            Format(Abs(LocMessage(CLoc).Dawn.LL(i)) - (expectedLL - LocMessage(CLoc).Dawn.CloudCover), "0.0")
                         Else
                             lblPoint.Text = lblPoint.Text & "Light-Level(" & i + 1 & ").  Value: " & _
                             Abs(LocMessage(CLoc).Dawn.LL(i)) & ". Time: " & _
                             Format(System.DateTime.FromOADate(LocMessage(CLoc).Dawn.TimeDate(i).ToOADate - 1), "dd-MMM HH:mm:ss") & _
                             ". Zenith: " & Format(zen, "0.##") & ", Error: " & _
-                            Format(Abs(LocMessage(CLoc).Dawn.LL(i)) - (testZen - LocMessage(CLoc).Dawn.CloudCover), "0.0")
+                            Format(Abs(LocMessage(CLoc).Dawn.LL(i)) - (expectedLL - LocMessage(CLoc).Dawn.CloudCover), "0.0")
                         End If
                     End If
                 End If
