@@ -613,11 +613,11 @@ NoData:
             ' Columns 10 to 14 are the latitude columns; Remove Calibration hides them again with
             ' a width of 0.
             With .flxMessage
-                .set_ColWidth(10, 765)
-                .set_ColWidth(11, 660)
-                .set_ColWidth(12, 945)
-                .set_ColWidth(13, 675)
-                .set_ColWidth(14, 675)
+                .set_ColWidth(ColumnPosition.collat, colLatWidth)
+                .set_ColWidth(ColumnPosition.colLatMSD, colLatMSDWidth)
+                .set_ColWidth(ColumnPosition.colLatU, colLatUWidth)
+                .set_ColWidth(ColumnPosition.colSLat, colSLatWidth)
+                .set_ColWidth(ColumnPosition.colNLat, colNLatWidth)
             End With
             Graphing.AxisLeft(.gMSDGraph, .gMSDPlot, "Error", 0, 30, 0, 5, False, False, False, False)
             Graphing.AxisBottom(.gMSDGraph, .gMSDPlot, "Latitude", -80, 80, -80, 20, False, False, False, False)
@@ -671,21 +671,21 @@ NoData:
         frmGPE.LatIsCalibrated = False
         With frmGPE
             With .flxMessage
-                .set_ColWidth(10, 0)
-                .set_ColWidth(11, 0)
-                .set_ColWidth(12, 0)
-                .set_ColWidth(13, 0)
-                .set_ColWidth(14, 0)
+                .set_ColWidth(ColumnPosition.collat, 0)
+                .set_ColWidth(ColumnPosition.colLatMSD, 0)
+                .set_ColWidth(ColumnPosition.colLatU, 0)
+                .set_ColWidth(ColumnPosition.colSLat, 0)
+                .set_ColWidth(ColumnPosition.colNLat, 0)
                 .Col = 0
                 ' Grid row I + 1 holds LocMessage(I). Per-message latitude results and cloud
                 ' covers are reset along with the visible cells.
                 For I = 0 To LocHeader.Nloc - 1
-                    .set_TextMatrix(I + 1, 10, "")
-                    .set_TextMatrix(I + 1, 11, "")
-                    .set_TextMatrix(I + 1, 12, "")
-                    .set_TextMatrix(I + 1, 13, "")
-                    .set_TextMatrix(I + 1, 14, "")
-                    .set_TextMatrix(I + 1, 6, "0")
+                    .set_TextMatrix(I + 1, ColumnPosition.collat, "")
+                    .set_TextMatrix(I + 1, ColumnPosition.colLatMSD, "")
+                    .set_TextMatrix(I + 1, ColumnPosition.colLatU, "")
+                    .set_TextMatrix(I + 1, ColumnPosition.colSLat, "")
+                    .set_TextMatrix(I + 1, ColumnPosition.colNLat, "")
+                    .set_TextMatrix(I + 1, ColumnPosition.colOffset, "0")
                     .Row = I + 1
                     .CellBackColor = System.Drawing.SystemColors.Control
                     LocMessage(I).LatProcessed = False
@@ -696,7 +696,7 @@ NoData:
                     LocMessage(I).LatOffset = 0
                     LocMessage(I).Dusk.CloudCover = 0
                     LocMessage(I).Dawn.CloudCover = 0
-                    .set_TextMatrix(I + 1, 7, "0 | 0")
+                    .set_TextMatrix(I + 1, ColumnPosition.colCloudCover, "0 | 0")
                 Next I
             End With
             .fraHemisphere.Visible = False
