@@ -514,15 +514,15 @@ NoData:
                 optDawnDusk.Enabled = True
                 ' Type 1 allows dusk only, 2 dawn only, and 3 both.
                 Select Case LocMessage(L).Type
-                    Case 1
+                    Case DawnDuskType.Dusk
                         optDusk.Enabled = True
                         optDawn.Enabled = False
                         optDawnDusk.Enabled = False
-                    Case 2
+                    Case DawnDuskType.Dawn
                         optDusk.Enabled = False
                         optDawn.Enabled = True
                         optDawnDusk.Enabled = False
-                    Case 3
+                    Case DawnDuskType.Pair
                         optDusk.Enabled = True
                         optDawn.Enabled = True
                         optDawnDusk.Enabled = True
@@ -1082,15 +1082,15 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
                 fraDawnDusk.Tag = "S" 'set them so won't loop back to this code
                 fraLocation.Tag = "S"
                 Select Case LocMessage(Lnum).Type
-                    Case 1
+                    Case DawnDuskType.Dusk
                         optDusk.Enabled = True
                         optDawn.Enabled = False
                         optDawnDusk.Enabled = False
-                    Case 2
+                    Case DawnDuskType.Dawn
                         optDusk.Enabled = False
                         optDawn.Enabled = True
                         optDawnDusk.Enabled = False
-                    Case 3
+                    Case DawnDuskType.Pair
                         optDusk.Enabled = True
                         optDawn.Enabled = True
                         optDawnDusk.Enabled = True
