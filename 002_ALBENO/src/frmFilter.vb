@@ -50,7 +50,7 @@ Public Class frmFilter
         I = 0
         For J As Int16 = 0 To LocHeader.Nloc - 1
             If LocMessage(J).Rejected = False Then
-                F(I) = Math.Abs(CShort(LocMessage(J).Dawn.CloudCover - LocMessage(J).Dusk.CloudCover)) : I += 1
+                F(I) = Math.Abs(LocMessage(J).Dawn.CloudCover - LocMessage(J).Dusk.CloudCover) : I += 1
             End If
         Next
         ReDim Preserve F(I - 1)

@@ -586,7 +586,7 @@ NoData:
                 ' The Tag stops udCC_ValueChanged from feeding the value back. The value must lie
                 ' within udCC's Minimum and Maximum, or NumericUpDown throws.
                 udCC.Tag = "X"
-                udCC.Value = CDec(CStr(LatCal.entries(J).CommonCloudCover))
+                udCC.Value = CDec(LatCal.entries(J).CommonCloudCover)
                 udCC.Tag = ""
             End If
             fraLocation.Tag = "" 'set switch back
@@ -1077,7 +1077,7 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
 
                 'Largely setting frames according to stored values
                 udCC.Tag = "X"
-                udCC.Value = CDec(CStr(.CommonCloudCover))
+                udCC.Value = CDec(.CommonCloudCover)
                 udCC.Tag = ""
                 fraDawnDusk.Tag = "S" 'set them so won't loop back to this code
                 fraLocation.Tag = "S"

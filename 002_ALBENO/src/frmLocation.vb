@@ -285,17 +285,17 @@ Friend Class frmLocation
 		gPlotLatLon.FirstPoint = True
 		For Each q In pts
 			If Not OnlyPaintMap Then
-				If Joined Then gPlotLong.Line(CDbl(q.Lon), q.T, p)
+				If Joined Then gPlotLong.Line(q.Lon, q.T, p)
 				If q.LonErr > 0 Then gPlotLong.Line(q.Lon - q.LonErr, q.T, q.Lon + q.LonErr, q.T, p)
 				If Box Then gPlotLong.PlotBox(q.Lon, q.T, p, b, 4) Else gPlotLong.PlotCross(q.Lon, q.T, p, 3)
 			End If
 			If q.HasLat Then
 				If Not OnlyPaintMap Then
-					If Joined Then gPlotLat.Line(q.T, CDbl(q.Lat), p)
+					If Joined Then gPlotLat.Line(q.T, q.Lat, p)
 					If q.LatHi > q.LatLo Then gPlotLat.Line(q.T, q.LatLo, q.T, q.LatHi, p)
 					If Box Then gPlotLat.PlotBox(q.T, q.Lat, p, b, 4) Else gPlotLat.PlotCross(q.T, q.Lat, p, 3)
 				End If
-				If Joined Then gPlotLatLon.Line(CDbl(q.Lon), CDbl(q.Lat), p)
+				If Joined Then gPlotLatLon.Line(q.Lon, q.Lat, p)
 				If q.LonErr > 0 Then gPlotLatLon.Line(q.Lon - q.LonErr, q.Lat, q.Lon + q.LonErr, q.Lat, p)
 				If q.LatHi > q.LatLo Then gPlotLatLon.Line(q.Lon, q.LatLo, q.Lon, q.LatHi, p)
 				If Box Then gPlotLatLon.PlotBox(q.Lon, q.Lat, p, b, 4) Else gPlotLatLon.PlotCross(q.Lon, q.Lat, p, 3)
