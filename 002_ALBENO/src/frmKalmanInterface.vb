@@ -34,8 +34,8 @@ Public Class frmKalmanInterface
     Private Sub frmKalmanInterface_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         filterParamFormInit.HideStdDevCol = True
         KfParamForm2.HideStdDevCol = False
-        filterParamFormInit.Engine = 1
-        KfParamForm2.Engine = 1
+        filterParamFormInit.Engine = KFilterParam.ENGINE_UKFSST
+        KfParamForm2.Engine = KFilterParam.ENGINE_UKFSST
         log = log4net.LogManager.GetLogger("MyApp")
         log4net.Config.XmlConfigurator.Configure()
         log.Debug("frmKalmanInterface_Load")
@@ -77,8 +77,8 @@ Public Class frmKalmanInterface
     End Sub
 
     Private Sub ukfsstRdBtn_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ukfsstRdBtn.CheckedChanged
-        filterParamFormInit.Engine = 1
-        KfParamForm2.Engine = 1
+        filterParamFormInit.Engine = KFilterParam.ENGINE_UKFSST
+        KfParamForm2.Engine = KFilterParam.ENGINE_UKFSST
         fraSST.Enabled = True
         'Fill in form with old values if they exist
         Dim initParams As New UKFSSTParams
@@ -94,8 +94,8 @@ Public Class frmKalmanInterface
     End Sub
 
     Private Sub kfTrackRdBtn_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles kfTrackRdBtn.CheckedChanged
-        filterParamFormInit.Engine = 2
-        KfParamForm2.Engine = 2
+        filterParamFormInit.Engine = KFilterParam.ENGINE_KFTRACK
+        KfParamForm2.Engine = KFilterParam.ENGINE_KFTRACK
         fraSST.Enabled = False
         'Fill in form with old values if they exist
         Dim initParams As New KFTrackParam
