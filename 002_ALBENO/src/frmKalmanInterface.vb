@@ -615,13 +615,11 @@ Public Class frmKalmanInterface
     End Property
 
     Public Function MessageUser(ByVal message As String, ByVal caption As String, ByVal boxButtons As MessageBoxButtons, ByVal icon As MessageBoxIcon) As DialogResult Implements IProgressReporter.MessageUser
-        Dim statusResult As DialogResult = MessageBox.Show(message, caption, boxButtons, icon)
-        Return statusResult
+        Return MessageBox.Show(message, caption, boxButtons, icon)
     End Function
 
     Public Function MessageUser(ByVal message As String, ByVal caption As String, ByVal boxButtons As MessageBoxButtons, ByVal icon As MessageBoxIcon, ByVal defBtn As MessageBoxDefaultButton) As DialogResult Implements IProgressReporter.MessageUser
-        Dim statusResult As DialogResult = MessageBox.Show(message, caption, boxButtons, icon, defBtn)
-        Return statusResult
+        Return MessageBox.Show(message, caption, boxButtons, icon, defBtn)
     End Function
 
     Public Function ShowFormAsDialog(ByVal form As System.Windows.Forms.Form) As System.Windows.Forms.DialogResult Implements IProgressReporter.ShowFormAsDialog
