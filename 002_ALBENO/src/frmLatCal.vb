@@ -431,10 +431,10 @@ Friend Class frmLatCal
                         gLCPlot.Line(d, LL, System.Drawing.Pens.Black)
                     Next d
                 Case 2 'arctan
-                    LL = MinLL + co(2) * (0.5 + Math.Atan(-(d - co(0)) * co(1)) / 3.14159265358979)
+                    LL = MinLL + co(2) * (0.5 + Math.Atan(-(d - co(0)) * co(1)) / Math.PI)
                     gLCPlot.gSet(d, LL)
                     For d = gLCPlot.ScaleLeft + 1 To gLCPlot.ScaleLeft + gLCPlot.ScaleWidth Step 1
-                        LL = MinLL + co(2) * (0.5 + Math.Atan(-(d - co(0)) * co(1)) / 3.14159265358979)
+                        LL = MinLL + co(2) * (0.5 + Math.Atan(-(d - co(0)) * co(1)) / Math.PI)
                         gLCPlot.Line(d, LL, System.Drawing.Pens.Black)
                     Next d
             End Select
@@ -964,10 +964,10 @@ Sub mnuFitTypeL_Click(ByVal eventSender As System.Object, ByVal eventArgs As Sys
                         gLCPlot.Line(d, ll, System.Drawing.Pens.Black)
                     Next d
                 Case 2 'ArcTan
-                    ll = MinLL + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(d - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979)
+                    ll = MinLL + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(d - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI)
                     gLCPlot.gSet(d, ll)
                     For d = gLCPlot.ScaleLeft + 1 To gLCPlot.ScaleLeft + gLCPlot.ScaleWidth Step 1
-                        ll = MinLL + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(d - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / 3.14159265358979)
+                        ll = MinLL + LocHeader.ZtoLLcoef(2) * (0.5 + Math.Atan(-(d - LocHeader.ZtoLLcoef(0)) * LocHeader.ZtoLLcoef(1)) / Math.PI)
                         gLCPlot.Line(d, ll, System.Drawing.Pens.Black)
                     Next d
             End Select
