@@ -100,11 +100,11 @@ Partial Friend Class frmGPE
                     pnlMSDGraph.Visible = True
                     With flxMessage
                         ' Widths are in twips.
-                        .set_ColWidth(10, 765)
-                        .set_ColWidth(11, 660)
-                        .set_ColWidth(12, 945)
-                        .set_ColWidth(13, 675) 'lat error
-                        .set_ColWidth(14, 675) 'long error
+                        .set_ColWidth(ColumnPosition.collat, colLatWidth)
+                        .set_ColWidth(ColumnPosition.colLatMSD, colLatMSDWidth)
+                        .set_ColWidth(ColumnPosition.colLatU, colLatUWidth)
+                        .set_ColWidth(ColumnPosition.colSLat, colSLatWidth) 'lat error
+                        .set_ColWidth(ColumnPosition.colNLat, colNLatWidth) 'long error
                     End With
                 End If
             Case "Reject"
@@ -126,11 +126,11 @@ Partial Friend Class frmGPE
                     fraHemisphere.Visible = True
                     pnlMSDGraph.Visible = True
                     With flxMessage
-                        .set_ColWidth(10, 765)
-                        .set_ColWidth(11, 660)
-                        .set_ColWidth(12, 945)
-                        .set_ColWidth(13, 675) 'lat error
-                        .set_ColWidth(14, 675) 'long error
+                        .set_ColWidth(ColumnPosition.collat, colLatWidth)
+                        .set_ColWidth(ColumnPosition.colLatMSD, colLatMSDWidth)
+                        .set_ColWidth(ColumnPosition.colLatU, colLatUWidth)
+                        .set_ColWidth(ColumnPosition.colSLat, colSLatWidth) 'lat error
+                        .set_ColWidth(ColumnPosition.colNLat, colNLatWidth) 'long error
                     End With
                 End If
             Case "Junk"
@@ -150,11 +150,11 @@ Partial Friend Class frmGPE
                 ' hidden.
                 LocHeader.LatCalibrated = False
                 With flxMessage
-                    .set_ColWidth(10, 0)
-                    .set_ColWidth(11, 0)
-                    .set_ColWidth(12, 0)
-                    .set_ColWidth(13, 0) 'lat error
-                    .set_ColWidth(14, 0) 'long error
+                    .set_ColWidth(ColumnPosition.collat, 0)
+                    .set_ColWidth(ColumnPosition.colLatMSD, 0)
+                    .set_ColWidth(ColumnPosition.colLatU, 0)
+                    .set_ColWidth(ColumnPosition.colSLat, 0) 'lat error
+                    .set_ColWidth(ColumnPosition.colNLat, 0) 'long error
                 End With
                 fraHemisphere.Visible = False
                 pnlMSDGraph.Visible = False

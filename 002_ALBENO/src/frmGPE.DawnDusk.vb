@@ -149,17 +149,17 @@ NextI:
 			iLoc2 = iLoc + 1
 			' A dusk (type 1) followed within 24 hours by a dawn (type 2), or a dawn followed by a
 			' dusk, merges into the earlier message as type 3, keeping the deeper daily depth.
-			If LocMessage(iLoc).Type = 1 And LocMessage(iLoc2).Type = 2 And DateDiff(DateInterval.Hour, LocMessage(iLoc).Dusk.TimeDate(0), LocMessage(iLoc2).Dawn.TimeDate(0)) < 24 Then
+			If LocMessage(iLoc).Type = DawnDuskType.Dusk And LocMessage(iLoc2).Type = DawnDuskType.Dawn And DateDiff(DateInterval.Hour, LocMessage(iLoc).Dusk.TimeDate(0), LocMessage(iLoc2).Dawn.TimeDate(0)) < 24 Then
 				LocMessage(iLoc2).Dawn.CopyTo(LocMessage(iLoc).Dawn)
-				LocMessage(iLoc).Type = 3
+				LocMessage(iLoc).Type = DawnDuskType.Pair
 				LocMessage(iLoc).DeepestDailyDepth = Math.Max(LocMessage(iLoc).DeepestDailyDepth, LocMessage(iLoc2).DeepestDailyDepth)
-			ElseIf LocMessage(iLoc).Type = 2 And LocMessage(iLoc2).Type = 1 And DateDiff(DateInterval.Hour, LocMessage(iLoc).Dawn.TimeDate(0), LocMessage(iLoc2).Dusk.TimeDate(0)) < 24 Then
+			ElseIf LocMessage(iLoc).Type = DawnDuskType.Dawn And LocMessage(iLoc2).Type = DawnDuskType.Dusk And DateDiff(DateInterval.Hour, LocMessage(iLoc).Dawn.TimeDate(0), LocMessage(iLoc2).Dusk.TimeDate(0)) < 24 Then
 				LocMessage(iLoc2).Dusk.CopyTo(LocMessage(iLoc).Dusk)
 				'Modify dates to Dawn + 1 (so that it is guarenteed earlier than Dawn) but preserve time of day.
 				For i = 0 To LocHeader.nLL - 1
 					LocMessage(iLoc).Dusk.TimeDate(i) = LocMessage(iLoc).Dusk.TimeDate(i).AddDays(-1)
 				Next
-				LocMessage(iLoc).Type = 3
+				LocMessage(iLoc).Type = DawnDuskType.Pair
 				LocMessage(iLoc).DeepestDailyDepth = Math.Max(LocMessage(iLoc).DeepestDailyDepth, LocMessage(iLoc2).DeepestDailyDepth)
 			Else
 				LocMessage(iLoc).Rejected = True

@@ -24,7 +24,7 @@ Partial Class frmGPE
         On Error GoTo lExit
         ' A negative CLoc means no message is selected, so nothing is drawn.
         If CLoc < 0 Then savpen.Dispose() : Exit Sub
-        mnuLongitude1.Enabled = (LocMessage(CLoc).Type = 3)
+        mnuLongitude1.Enabled = (LocMessage(CLoc).Type = DawnDuskType.Pair)
         'still something in the array
 
         'if the row hasn't changed then don't chnage anything in the flex grid

@@ -179,7 +179,7 @@ ApplyLimits:
             ' 24-35 dusk and 36-47 dawn ("D" columns). And binds tighter than Or, so Type 2 blocks
             ' the dusk columns and Type 1 blocks the dawn columns.
             cl = flxMessage.Col - 15
-            If cl >= 0 And cl < 12 And Not LocMessage(CLoc).Type = 2 Or cl >= 12 And cl < 24 And Not LocMessage(CLoc).Type = 1 Then
+            If cl >= 0 And cl < 12 And Not LocMessage(CLoc).Type = DawnDuskType.Dawn Or cl >= 12 And cl < 24 And Not LocMessage(CLoc).Type = DawnDuskType.Dusk Then
                 ' L columns are passed to the plot handlers as 1 to 24 in pctPlot.Tag, and D
                 ' columns below as -1 to -24.
                 pctPlot.Tag = cl + 1
@@ -191,7 +191,7 @@ ApplyLimits:
                 ' Puts the grid column back to the clicked cell after the plot handlers run.
                 flxMessage.Col = L
             End If
-            If cl >= 24 And cl < 36 And Not LocMessage(CLoc).Type = 2 Or cl >= 36 And cl < 48 And Not LocMessage(CLoc).Type = 1 Then
+            If cl >= 24 And cl < 36 And Not LocMessage(CLoc).Type = DawnDuskType.Dawn Or cl >= 36 And cl < 48 And Not LocMessage(CLoc).Type = DawnDuskType.Dusk Then
                 pctPlot.Tag = -(cl - 23)
                 Call pctPlot_MouseDown(pctPlot, New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.None, 0, 0, 0, 0))
                 Call pctPlot_MouseUp(pctPlot, New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.None, 0, 0, 0, 0))
@@ -228,7 +228,7 @@ ApplyLimits:
                     Exit Sub
                 End If
                 Col = Col - 15
-                If Col >= 0 And Col < 12 And Not LocMessage(CLoc).Type = 2 Or Col >= 12 And Col < 24 And Not LocMessage(CLoc).Type = 1 Then
+                If Col >= 0 And Col < 12 And Not LocMessage(CLoc).Type = DawnDuskType.Dawn Or Col >= 12 And Col < 24 And Not LocMessage(CLoc).Type = DawnDuskType.Dusk Then
                     If Col < 12 Then
                         ' The sign of LL marks the point's state: positive is in use and can be
                         ' erased, negative is erased and can be restored. At 0 the tooltip is left
@@ -245,7 +245,7 @@ ApplyLimits:
                             ToolTip1.SetToolTip(flxMessage, "Click to restore data point")
                         End If
                     End If
-                ElseIf Col >= 24 And Col < 36 And Not LocMessage(CLoc).Type = 2 Or Col >= 36 And Col < 48 And Not LocMessage(CLoc).Type = 1 Then
+                ElseIf Col >= 24 And Col < 36 And Not LocMessage(CLoc).Type = DawnDuskType.Dawn Or Col >= 36 And Col < 48 And Not LocMessage(CLoc).Type = DawnDuskType.Dusk Then
                     If Col < 36 Then
                         ' The D columns look up the same Dusk.LL and Dawn.LL entries as the L
                         ' columns.
@@ -505,113 +505,113 @@ Failure:
             .Height = VB6.TwipsToPixelsY(2315)
             ' 63 columns: 15 summary columns plus four blocks of 12 light-point columns. Columns
             ' of width 0 are hidden but still hold data.
-            .Cols = 63
+            .Cols = ColumnPosition.colTotal
 
             'Message list column headings
             .Row = 0
-            .Col = 0
+            .Col = ColumnPosition.colRecord
             ' A double-height header with word wrap lets long headings fit on two lines.
             .set_RowHeight(0, .get_RowHeight(0) * 2)
             .WordWrap = True
             .Text = "#"
-            .set_ColAlignment(0, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(0, 405)
+            .set_ColAlignment(ColumnPosition.colRecord, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colRecord, colRecordWidth)
 
-            .Col = 1
+            .Col = ColumnPosition.colDate
             .Text = "Date"
-            .set_ColAlignment(1, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(1, 900)
+            .set_ColAlignment(ColumnPosition.colDate, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colDate, colDateWidth)
 
-            .Col = 2
+            .Col = ColumnPosition.colTime
             .Text = "Time"
-            .set_ColAlignment(2, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(2, 750)
+            .set_ColAlignment(ColumnPosition.colTime, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colTime, colTimeWidth)
 
-            .Col = 3
+            .Col = ColumnPosition.colMid
             .Text = "Mid-"
-            .set_ColAlignment(3, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(3, 435)
+            .set_ColAlignment(ColumnPosition.colMid, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colMid, colMidWidth)
 
-            .Col = 4
+            .Col = ColumnPosition.colLon
             .Text = "Longitude -180 to 180"
-            .set_ColAlignment(4, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(4, 1020)
+            .set_ColAlignment(ColumnPosition.colLon, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colLon, colLonWidth)
 
-            .Col = 8
+            .Col = ColumnPosition.colscale
             .Text = "LL Scale"
-            .set_ColAlignment(8, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(8, 0)
+            .set_ColAlignment(ColumnPosition.colscale, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colscale, 0)
 
-            .Col = 9
+            .Col = ColumnPosition.colN
             .Text = "LL Count"
-            .set_ColAlignment(9, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(9, 0)
+            .set_ColAlignment(ColumnPosition.colN, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colN, 0)
 
-            .Col = 5
+            .Col = ColumnPosition.colRepeat
             .Text = "Repeats"
-            .set_ColAlignment(5, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(5, 690)
+            .set_ColAlignment(ColumnPosition.colRepeat, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colRepeat, colRepeatWidth)
 
-            .Col = 6
+            .Col = ColumnPosition.colOffset
             .Text = "Offset"
-            .set_ColAlignment(6, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(6, 0)
+            .set_ColAlignment(ColumnPosition.colOffset, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colOffset, 0)
 
-            .Col = 7
+            .Col = ColumnPosition.colCloudCover
             .Text = "Cloud Cover"
-            .set_ColAlignment(7, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(7, 690)
+            .set_ColAlignment(ColumnPosition.colCloudCover, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colCloudCover, colCloudCoverWidth)
 
-            .Col = 10
+            .Col = ColumnPosition.collat
             .Text = "Latitude"
-            .set_ColAlignment(10, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(10, 0)
+            .set_ColAlignment(ColumnPosition.collat, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.collat, 0)
 
-            .Col = 11
+            .Col = ColumnPosition.colLatMSD
             .Text = "Latitude MSD"
-            .set_ColAlignment(11, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(11, 0)
+            .set_ColAlignment(ColumnPosition.colLatMSD, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colLatMSD, 0)
 
-            .Col = 12
+            .Col = ColumnPosition.colLatU
             .Text = "Latitude Uncertainty"
-            .set_ColAlignment(12, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(12, 0)
+            .set_ColAlignment(ColumnPosition.colLatU, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colLatU, 0)
 
-            .Col = 13
+            .Col = ColumnPosition.colSLat
             .Text = "South Latitude"
-            .set_ColAlignment(13, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(13, 0)
+            .set_ColAlignment(ColumnPosition.colSLat, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colSLat, 0)
 
-            .Col = 14
+            .Col = ColumnPosition.colNLat
             .Text = "North Latitude"
-            .set_ColAlignment(14, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-            .set_ColWidth(14, 0)
+            .set_ColAlignment(ColumnPosition.colNLat, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+            .set_ColWidth(ColumnPosition.colNLat, 0)
 
 
             ' Dusk L and D columns are 15-26 and 39-50; dawn L and D columns below are 27-38 and
             ' 51-62. This is the layout the click and mouse-move handlers decode.
             For I = 0 To 11
-                .Col = 15 + I
+                .Col = ColumnPosition.colLL + I
                 .Text = "Dsk L" & CStr(I + 1)
-                .set_ColAlignment(15 + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-                .set_ColWidth(15 + I, 0)
+                .set_ColAlignment(ColumnPosition.colLL + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+                .set_ColWidth(ColumnPosition.colLL + I, 0)
 
 
-                .Col = 39 + I
+                .Col = ColumnPosition.colDep + I
                 .Text = "Dsk D" & CStr(I + 1)
-                .set_ColAlignment(39 + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-                .set_ColWidth(39 + I, 0)
+                .set_ColAlignment(ColumnPosition.colDep + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+                .set_ColWidth(ColumnPosition.colDep + I, 0)
             Next I
             For I = 12 To 23
-                .Col = 15 + I
+                .Col = ColumnPosition.colLL + I
                 .Text = "Dwn L" & CStr(I - 11)
-                .set_ColAlignment(15 + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-                .set_ColWidth(15 + I, 0)
+                .set_ColAlignment(ColumnPosition.colLL + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+                .set_ColWidth(ColumnPosition.colLL + I, 0)
 
-                .Col = 39 + I
+                .Col = ColumnPosition.colDep + I
                 .Text = "Dwn D" & CStr(I - 11)
-                .set_ColAlignment(39 + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
-                .set_ColWidth(39 + I, 0)
+                .set_ColAlignment(ColumnPosition.colDep + I, MSFlexGridLib.AlignmentSettings.flexAlignCenterCenter)
+                .set_ColWidth(ColumnPosition.colDep + I, 0)
             Next I
 
         End With

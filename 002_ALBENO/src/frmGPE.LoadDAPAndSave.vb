@@ -628,11 +628,11 @@ Err_Open:
         With flxMessage
             ' Zero width hides the latitude columns 10 to 14. They are also emptied for every row
             ' below.
-            .set_ColWidth(10, 0)
-            .set_ColWidth(11, 0)
-            .set_ColWidth(12, 0)
-            .set_ColWidth(13, 0)
-            .set_ColWidth(14, 0)
+            .set_ColWidth(ColumnPosition.collat, 0)
+            .set_ColWidth(ColumnPosition.colLatMSD, 0)
+            .set_ColWidth(ColumnPosition.colLatU, 0)
+            .set_ColWidth(ColumnPosition.colSLat, 0)
+            .set_ColWidth(ColumnPosition.colNLat, 0)
             ' With Col fixed at 0, CellBackColor below resets column 0 of each row.
             .Col = 0
 

@@ -407,7 +407,7 @@ Partial Friend Class frmGPE
 
                             ' Type 1 with Midnight set marks a dusk record; dawn records use Type
                             ' 2 without it.
-                            .Type = 1
+                            .Type = DawnDuskType.Dusk
                             .Midnight = True
                         End With
 
@@ -523,7 +523,7 @@ Partial Friend Class frmGPE
                             .Dawn.TravelMetric = Val(GetSubString(Text, iColTravelMetric))
                             .Dawn.FoundPrevious = Not (GetSubString(Text, iColFoundPrevious) = "")
 
-                            .Type = 2
+                            .Type = DawnDuskType.Dawn
                             .Midnight = False
                         End With
                     End If
