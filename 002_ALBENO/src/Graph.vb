@@ -50,12 +50,9 @@ Public Class Graph
     ''' fields again afterwards.
     ''' </summary>
     Public Sub Resize()
-        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         bm = Nothing
         bm = New Bitmap(pb.Width, pb.Height, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
-        pb.Image = bm
-        gr = System.Drawing.Graphics.FromImage(bm)
-        oldGr.Dispose() : oldBm.Dispose()
+        ShowBitmap()
         gr.Clear(pb.BackColor)
         ScaleHeight = pb.Height
         ScaleWidth = pb.Width
@@ -405,11 +402,8 @@ Public Class Graph
     ''' bitmap and Graphics are disposed. The scale settings are not copied.
     ''' </summary>
     Public Sub Load(ByVal g As Graph)
-        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         bm = CType(g.bm.Clone, Bitmap)
-        pb.Image = bm
-        gr = System.Drawing.Graphics.FromImage(bm)
-        oldGr.Dispose() : oldBm.Dispose()
+        ShowBitmap()
         pb.Refresh()
     End Sub
 
@@ -488,10 +482,18 @@ Public Class Graph
         ' Restores a clone, so the same snapshot can be restored many times. Calling this before
         ' the matching Save leaves nothing to clone and throws. The picture box is not refreshed
         ' here. The bitmap and Graphics replaced are disposed.
-        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         If UseMap Then bm = bmMap.Clone Else bm = bmSave.Clone
+        ShowBitmap()
+    End Sub
+
+    ''' <summary>
+    ''' Shows bm in the picture box and draws on it from now on; the bitmap and Graphics it replaces
+    ''' are disposed.
+    ''' </summary>
+    Private Sub ShowBitmap()
+        Dim oldGr As Graphics = gr, oldBm As Image = pb.Image
         pb.Image = bm
-        gr = Graphics.FromImage(bm)
+        gr = System.Drawing.Graphics.FromImage(bm)
         oldGr.Dispose() : oldBm.Dispose()
     End Sub
 
